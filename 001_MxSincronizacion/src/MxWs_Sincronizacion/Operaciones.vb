@@ -1,0 +1,16 @@
+Namespace MxWs_Sincronizacion
+''' <summary>
+''' Inicio is implicitly 0. The namespace must match the service contract for serialization.
+''' </summary>
+<System.Xml.Serialization.XmlTypeAttribute( _
+    Namespace:="http://tempuri.org/MxBioSign/wsZendaLor_40")> _
+Public Enum Operaciones
+
+    Inicio
+
+    Fragmentacion = 1
+
+    Consulta = 2
+
+End Enum
+End Namespace
