@@ -1,6 +1,6 @@
 Imports MxStdBioSign.Configura_Nodos
 Imports MxUpdateBioSign
-Imports System.Data.OleDb
+Imports OleDb
 Imports MxStdBioSign
 
 ''' <summary>

@@ -1,5 +1,5 @@
 Imports MxUpdateBioSign
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Runtime.InteropServices
 
 Public Module MxFc_Funciones

@@ -3,7 +3,7 @@ Imports System.Diagnostics
 Imports MxSincronizacion
 Imports System.IO
 Imports System.Data
-Imports System.Data.OleDb
+Imports OleDb
 Imports MxUpdateBioSign
 Imports System.Threading
 Imports System.Net.NetworkInformation

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Timers
-Imports System.Data.OleDb
+Imports OleDb
 Imports ADODB
 
 Public Class MxCl_Procesos

@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+Imports OleDb
 Module MxFc_Calculos
 
     Public Sub calculos_Registros(ByVal Id_Registro As Long, ByVal Id_Empresa As Long, ByVal Id_Persona As Long, ByRef obx_Coneccion As OleDbConnection)

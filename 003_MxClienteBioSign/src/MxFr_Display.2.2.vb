@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+Imports OleDb
 Imports MxStdBioSign
 Partial Public Class MxFr_Display
 

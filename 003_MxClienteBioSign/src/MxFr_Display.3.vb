@@ -81,11 +81,11 @@ Partial Public Class MxFr_Display
     ''' </summary>
     Private Sub mnuMarcacionClave_Click(ByVal sender As System.Object, _
     ByVal e As System.EventArgs)
-        Dim Conn As System.Data.OleDb.OleDbConnection
+        Dim Conn As OleDb.OleDbConnection
         FlagMarcaRut = False
         Apagate()
         If IsNothing(obx_FrmMarcacion) Then
-            Conn = New System.Data.OleDb.OleDbConnection(strCon)
+            Conn = New OleDb.OleDbConnection(strCon)
             Conn.Open()
             obx_FrmMarcacion = New MxFr_MarcacionClave()
             obx_FrmMarcacion.cnx_SQL = Conn

@@ -112,9 +112,9 @@ Partial Public Class MxFr_Display
     ''' Stamps the last-use date on every fingerprint row of the person, not only the finger that
     ''' matched. A failure is logged and swallowed so the marking is not interrupted.
     ''' </summary>
-    Private Sub ActualizaFHUsoHUella(ByVal IDPersonaAux As Long, ByRef cnBaseAux As System.Data.OleDb.OleDbConnection)
+    Private Sub ActualizaFHUsoHUella(ByVal IDPersonaAux As Long, ByRef cnBaseAux As OleDb.OleDbConnection)
 
-        Dim cmdActualizaFHuellas As System.Data.OleDb.OleDbCommand
+        Dim cmdActualizaFHuellas As OleDb.OleDbCommand
         Dim sqlActualizaFHUsoHUella As String
 
         Dim FechaAct As Date

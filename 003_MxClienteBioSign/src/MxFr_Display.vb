@@ -1,5 +1,5 @@
 Imports System.Threading
-Imports System.Data.OleDb
+Imports OleDb
 Imports MxStdBioSign.MxCL_Log_BioSign
 Imports MxStdBioSign.FuncionesGlobales
 
@@ -374,7 +374,7 @@ Partial Public Class MxFr_Display
 
     End Function
 
-    Private Sub AlgPresencia(ByVal ObjEmpleado As MxCL_Personal, ByVal FechaHora As DateTime, ByRef cnbase As System.Data.OleDb.OleDbConnection)
+    Private Sub AlgPresencia(ByVal ObjEmpleado As MxCL_Personal, ByVal FechaHora As DateTime, ByRef cnbase As OleDb.OleDbConnection)
         Dim FT As Double = 0
         Dim ObjCnfAplic As New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
         ' Clearing the record id and setting "AC" here means a later button press inserts a new

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 Imports Microsoft.Win32
 Imports System.Management
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Threading
 
 Imports System.Security.Cryptography

@@ -571,7 +571,7 @@ Partial Public Class MxFr_Display2
     ' -----------------------------------------
     'Estado botones
     ' -----------------------------------------
-    Private Function es_completo(ByVal Id_Registro As Long, ByRef objConeccion As System.Data.OleDb.OleDbConnection) As Boolean
+    Private Function es_completo(ByVal Id_Registro As Long, ByRef objConeccion As OleDb.OleDbConnection) As Boolean
 
         Dim fila As System.Data.DataTable = New System.Data.DataTable
 

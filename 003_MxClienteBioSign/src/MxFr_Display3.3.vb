@@ -6,7 +6,7 @@ Imports ADODB
 Imports System.Math
 Imports System.Collections
 Imports MxStdBioSign.MxCL_ConfXML
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Net.Sockets
 Imports System.Threading
 #End If

@@ -18,7 +18,7 @@ Imports ADODB
 Imports System.Web.Mail
 Imports System.Web.UI.WebControls
 
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Drawing.Printing
 
 Partial Public Class MxFr_Display3
