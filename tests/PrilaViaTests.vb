@@ -22,3 +22,61 @@ Public Class PrilaViaTests
     End Sub
 
 End Class
+
+Public Class CapturaTests
+
+    Private Function Soltar(ByVal Dedo As Integer, ByVal Muestra As Integer) As Func(Of Boolean)
+        Return Function()
+                   ' The next finger goes on the sensor once the previous image was consumed.
+                   If Directory.Exists(AxGrFingerXLib.AxGrFingerXCtrl.CarpetaLector) AndAlso Directory.GetFiles(AxGrFingerXLib.AxGrFingerXCtrl.CarpetaLector).Length > 0 Then Return False
+                   If Abierta(Of frmCaptura)() Is Nothing Then Return False
+                   PonerDedo(Dedo, Muestra)
+                   Return True
+               End Function
+    End Function
+
+    Private Function Pulsar(ByVal Boton As Func(Of frmCaptura, System.Windows.Forms.Button)) As Func(Of Boolean)
+        Return Function()
+                   Dim Dialogo As frmCaptura = Abierta(Of frmCaptura)()
+                   If Dialogo Is Nothing OrElse Directory.GetFiles(AxGrFingerXLib.AxGrFingerXCtrl.CarpetaLector).Length > 0 OrElse Not Boton(Dialogo).Enabled Then Return False
+                   Boton(Dialogo).PerformClick()
+                   Return True
+               End Function
+    End Function
+
+    <Fact>
+    Public Sub CapturaHuellas_GuardaTresMuestrasDelMismoDedoEnOrden()
+        Dim Sensor = NuevoLector()
+        Dim Huellas = ConPasos(Function() Captura.CapturaHuellas(3, Sensor),
+                               Soltar(1, 1), Soltar(2, 1), Soltar(1, 2), Soltar(1, 3), Pulsar(Function(d) d.btnAceptar))
+        Assert.NotNull(Huellas)
+        Assert.Equal(3, Huellas.Length)
+        For i As Integer = 0 To 2
+            Assert.Equal(PlantillaDe(Sensor, 1, i + 1).CRC32, Huellas(i).Template.CRC32)
+            Assert.True(Huellas(i).Template.Size > 0)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub CapturaHuellas_CanceladaDevuelveNothing()
+        Dim Sensor = NuevoLector()
+        Dim Huellas = ConPasos(Function() Captura.CapturaHuellas(3, Sensor), Soltar(1, 1), Pulsar(Function(d) d.btnCancelar))
+        Assert.Null(Huellas)
+    End Sub
+
+    <Fact>
+    Public Sub IdentificaHuella_EncuentraLaClaveDelDedoEnrolado()
+        Dim Sensor = NuevoLector()
+        Dim Busqueda As New Reconocimiento(Sensor)
+        For Dedo As Integer = 1 To 4
+            Busqueda.Plantillas.Add("P" & Dedo, PlantillaDe(Sensor, Dedo, 1))
+        Next
+        Dim Puntaje As Integer
+        Dim Clave As Object = Nothing
+        Assert.Equal(1L, Busqueda.IdentificaHuella(PlantillaDe(Sensor, 3, 2), Puntaje, Clave))
+        Assert.Equal("P3", Clave)
+        Assert.Equal(0L, Busqueda.IdentificaHuella(PlantillaDe(Sensor, 9, 1), Puntaje, Clave))
+        Assert.Equal(CLng(Reconocimiento.ERR_INVALID_TEMPLATE), Busqueda.IdentificaHuella(New Definiciones_Generales.TTemplate, Puntaje, Clave))
+    End Sub
+
+End Class

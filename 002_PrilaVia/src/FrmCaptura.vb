@@ -101,7 +101,7 @@ Friend Class frmCaptura
             'Finalizo el proceso de Captura
             CapturaOk = True
             btnAceptar.Enabled = True
-            btnAceptar.Image = System.Drawing.Image.FromFile(Application.StartupPath + "..\img\Botones\Btn_Aceptar.png")
+            btnAceptar.Image = System.Drawing.Image.FromFile(IO.Path.Combine(Application.StartupPath, "..", "img", "Botones", "Btn_Aceptar.png"))
             btnAceptar.Select()
             ' Capture stops here, so no later reading can add more than CantidadMuestras samples.
             oCaptura.FinalizaCaptura()
