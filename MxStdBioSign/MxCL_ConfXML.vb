@@ -15,6 +15,7 @@ Namespace MxStdBioSign
         Public IDCliente As Long
         Public IDPunto As Long
         Public VersionUpgrade As String = ""
+        Public ShowDialogSync As String = ""
 
         Public Sub New(ByVal RutaArchivoXML As String)
             For i As Integer = 1 To 4
@@ -25,6 +26,7 @@ Namespace MxStdBioSign
             Long.TryParse(ExtraerValoresXML(RutaArchivoXML, "IDCLIENTE"), IDCliente)
             Long.TryParse(ExtraerValoresXML(RutaArchivoXML, "IDPUNTO"), IDPunto)
             VersionUpgrade = ExtraerValoresXML(RutaArchivoXML, "NEWVERSION")
+            ShowDialogSync = ExtraerValoresXML(RutaArchivoXML, "SHOWDIALOGSYNC")
         End Sub
 
         ''' <summary>
