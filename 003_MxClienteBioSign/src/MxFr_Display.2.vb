@@ -20,7 +20,7 @@ Imports MxStdBioSign.MxWsc_Trabajadores
 Imports MxStdBioSign.MxWsc_Informes_Marcaciones
 
 Partial Public Class MxFr_Display
-    Inherits System.Windows.Forms.Form
+    Inherits MxFr_Display3
 #Region " Windows Form Designer generated code "
 
 #End Region

@@ -5,7 +5,7 @@ Imports ADODB
 Imports PrilaVia.Definiciones_Generales
 
 Partial Public Class MxFr_Display
-    Inherits System.Windows.Forms.Form
+    Inherits MxFr_Display3
 
     Private Sub Actualizahoradisplay()
 

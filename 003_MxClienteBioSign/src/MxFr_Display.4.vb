@@ -3,7 +3,7 @@ Imports PrilaVia.Definiciones_Generales
 Imports MxClienteBioSign.Definiciones_Generales
 Imports adodb
 Partial Public Class MxFr_Display
-    Inherits System.Windows.Forms.Form
+    Inherits MxFr_Display3
 #Region " Todo los Metodos Usados"
     ''' <summary>
     ''' Compares the captured template with every stored template not marked deleted. Returns the

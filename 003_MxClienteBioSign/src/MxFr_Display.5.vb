@@ -5,7 +5,7 @@ Imports PrilaVia
 Imports System.Threading
 
 Partial Public Class MxFr_Display
-    Inherits System.Windows.Forms.Form
+    Inherits MxFr_Display3
 
 
 #Region " Windows Form Designer generated code "
@@ -21,7 +21,6 @@ Partial Public Class MxFr_Display
 #End Region
 
     Private WithEvents TimerControlClave As Timers.Timer
-    Private Lapso_ActivoClave As Long
 
     Public Enum Decision_Marca
         Marcacion_Inferior = 0
@@ -48,15 +47,6 @@ Partial Public Class MxFr_Display
     Private FechaHoraActivado As DateTime
 
     Private obx_FrmMarcacion As MxFr_MarcacionClave
-
-    Private Sub TimerControlClave_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
-
-        If DateDiff(DateInterval.Second, FechaHoraActivado, FechaHoraReal()) >= Lapso_ActivoClave Then
-            Deshabilita_ModoClave()
-            Apagate()
-        End If
-
-    End Sub
 
     Private Sub ptbMarcaClave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 

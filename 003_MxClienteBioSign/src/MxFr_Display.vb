@@ -4,7 +4,7 @@ Imports MxStdBioSign.MxCL_Log_BioSign
 Imports MxStdBioSign.FuncionesGlobales
 
 Partial Public Class MxFr_Display
-    Inherits System.Windows.Forms.Form
+    Inherits MxFr_Display3
     Friend WithEvents btnEntrada As System.Windows.Forms.Button
     Friend WithEvents BtnSalColacion As System.Windows.Forms.Button
     Friend WithEvents BtnEntColacion As System.Windows.Forms.Button
@@ -236,36 +236,6 @@ Partial Public Class MxFr_Display
         oCaptura.FinalizaCaptura()
     End Sub
 
-    Private Sub MxFr_Display_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
-        ' A digit key triggers a punch only while the button panel is visible and that button is
-        ' enabled. Keys 1 to 4 map to entry, meal out, meal return and exit.
-        If ((e.KeyCode = Keys.NumPad1) Or (e.KeyCode = Keys.D1)) And btnEntrada.Enabled And PnlBtn.Visible Then
-            btnEntrada_Click(sender, e)
-        End If
-        If ((e.KeyCode = Keys.NumPad2) Or (e.KeyCode = Keys.D2)) And BtnSalColacion.Enabled And PnlBtn.Visible Then
-            BtnSalColacion_Click(sender, e)
-        End If
-
-        If ((e.KeyCode = Keys.NumPad3) Or (e.KeyCode = Keys.D3)) And BtnEntColacion.Enabled And PnlBtn.Visible Then
-            BtnEntColacion_Click(sender, e)
-
-        End If
-        If ((e.KeyCode = Keys.NumPad4) Or (e.KeyCode = Keys.D4)) And BtnSalida.Enabled And PnlBtn.Visible Then
-            BtnSalida_Click(sender, e)
-        End If
-    End Sub
-
-    Private Sub Desabilita_Habilita_Todo(ByVal Tipo As Boolean)
-
-        If Tipo = False Then
-            Retorna_MSG("E")
-            swicth_Paneles(Panel_Activo.Panel_Mensaje)
-        Else
-            swicth_Paneles(Panel_Activo.Panel_Botones)
-            tmrIngreso.Enabled = True
-        End If
-
-    End Sub
 
     Private Sub DesabilitaColacion()
 
@@ -277,80 +247,6 @@ Partial Public Class MxFr_Display
         Me.tmrIngreso.Enabled = True
 
     End Sub
-
-    ''' <summary>
-    ''' Both branches clear LblMensaje. Any message must therefore be set after the switch, as the
-    ''' click handlers do with Retorna_MSG.
-    ''' </summary>
-    Function swicth_Paneles(ByVal Panel As Panel_Activo)
-        Select Case Panel
-            Case Panel_Activo.Panel_Botones
-                Me.LblMensaje.Text = ""
-                Me.PnlBtn.Visible = True
-                Me.pnlMsg.Visible = False
-            Case Panel_Activo.Panel_Mensaje
-                Me.LblMensaje.Text = ""
-                Me.pnlMsg.Visible = True
-                ' The message panel is placed where the button panel sits, so the two take turns
-                ' in the same spot.
-                Me.pnlMsg.Location = Me.PnlBtn.Location
-                Me.PnlBtn.Visible = False
-        End Select
-    End Function
-    ''' <summary>
-    ''' Decides whether the stored day record already holds the punches its shape requires. It
-    ''' starts from True, so an id with no matching row counts as complete.
-    ''' </summary>
-    Private Function es_completo(ByVal Id_Registro As Long, ByRef objConeccion As OleDb.OleDbConnection) As Boolean
-        Dim adapRegEvento As OleDb.OleDbDataAdapter
-        Dim dtbRegEvento As DataTable = New DataTable
-        Dim sql As String
-        es_completo = True
-
-        sql = "Select * From MX13_REG_EVENTO  Where MX13_ID=? "
-        adapRegEvento = New OleDb.OleDbDataAdapter(sql, objConeccion)
-        adapRegEvento.SelectCommand.Parameters.Add("MX13_ID", Id_Registro)
-        adapRegEvento.MissingSchemaAction = MissingSchemaAction.AddWithKey
-        adapRegEvento.Fill(dtbRegEvento)
-        adapRegEvento.Dispose()
-        adapRegEvento = Nothing
-
-        If dtbRegEvento.Rows.Count > 0 Then
-            If Not IsDBNull(dtbRegEvento.Rows(0)("MX10_ASIGTURNO")) Then
-                ' A shift with both a second and a third slot needs all three earlier punches. A
-                ' shift without them needs only the first.
-                If Not IsDBNull(dtbRegEvento.Rows(0)("MX13_FH3_TURNO")) And Not IsDBNull(dtbRegEvento.Rows(0)("MX13_FH2_TURNO")) Then
-                    ' A punch counts as present when either its marked column or its _REAL column
-                    ' holds a value. The record is incomplete only when both are DBNull.
-                    If IsDBNull(dtbRegEvento.Rows(0)("MX13_FH3")) And IsDBNull(dtbRegEvento.Rows(0)("MX13_FH3_REAL")) Then
-                        es_completo = False
-                    ElseIf IsDBNull(dtbRegEvento.Rows(0)("MX13_FH2")) And IsDBNull(dtbRegEvento.Rows(0)("MX13_FH2_REAL")) Then
-                        es_completo = False
-                    ElseIf IsDBNull(dtbRegEvento.Rows(0)("MX13_FH1")) And IsDBNull(dtbRegEvento.Rows(0)("MX13_FH1_REAL")) Then
-                        es_completo = False
-                    End If
-                ElseIf IsDBNull(dtbRegEvento.Rows(0)("MX13_FH1")) And IsDBNull(dtbRegEvento.Rows(0)("MX13_FH1_REAL")) Then
-                    es_completo = False
-                End If
-            Else
-                ' Without an assigned shift, the first punch is required. The second and third
-                ' must be both present or both absent. Exactly one of them means a break half
-                ' recorded.
-                If IsDBNull(dtbRegEvento.Rows(0)("MX13_FH1")) Then
-                    es_completo = False
-                ElseIf Not IsDBNull(dtbRegEvento.Rows(0)("MX13_FH2")) And IsDBNull(dtbRegEvento.Rows(0)("MX13_FH3")) Then
-                    es_completo = False
-                ElseIf IsDBNull(dtbRegEvento.Rows(0)("MX13_FH2")) And Not IsDBNull(dtbRegEvento.Rows(0)("MX13_FH3")) Then
-                    es_completo = False
-                Else
-                    es_completo = True
-                End If
-            End If
-        End If
-
-        dtbRegEvento = Nothing
-
-    End Function
 
     ''' <summary>
     ''' Returns the minutes from FechaCadena2 to FechaCadena1. For example, "08:00" and "17:30" give
@@ -374,121 +270,5 @@ Partial Public Class MxFr_Display
 
     End Function
 
-    Private Sub AlgPresencia(ByVal ObjEmpleado As MxCL_Personal, ByVal FechaHora As DateTime, ByRef cnbase As OleDb.OleDbConnection)
-        Dim FT As Double = 0
-        Dim ObjCnfAplic As New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
-        ' Clearing the record id and setting "AC" here means a later button press inserts a new
-        ' record (id 0) rather than updating a prior one.
-        Id_RegistroEvento = 0
-        ProcesoActivo = "AC"
-
-        If TA = 0 Then
-            ' The comparison ignores case, so "no", "No" and "NO" all take this path.
-            If UCase(RegAsig) = "NO" Then
-                objEvento.Fecha_Server = Mx_Def_Generales.FechaHoraReal
-                objEvento.FechaHoraServer = Mx_Def_Generales.FechaHoraServer
-                objEvento.agregar_Registro(0, ObjEmpleado.IdPersonal, ObjEmpleado.idEmpresa, ObjEmpleado.idSucursal, ObjCnfAplic.IDCliente, FechaHora, ObjConfXML.IDPunto, "", 0)
-                Id_RegistroEvento = Mx_Def_Generales.Identity(cnbase, Nothing)
-                Mx_Def_Generales.objSinUnico.Agregar_RegaCola(Id_RegistroEvento)
-                ' The id is needed only to queue the sync. It is zeroed at once so nothing else
-                ' reuses it.
-                Id_RegistroEvento = 0
-
-                Retorna_MSG("D2")
-
-                Fin_Marcacion()
-
-            Else
-                VarEstado = "EE2"
-                Me.lblTurno.Text = "Usted no tiene registro"
-
-                Me.lblPersona.Text = ObjEmpleado.Nombre & " " & ObjEmpleado.APaterno & " " & ObjEmpleado.AMaterno
-
-                Me.lblHora.Text = FechaHora
-
-                Dim cnbase2 As New OleDb.OleDbConnection
-
-                cnbase2.ConnectionString = Mx_Def_Generales.strCon
-                cnbase2.Open()
-
-                Dim ObjEvent As New MxCl_RegEventos(cnbase2)
-                ' Id_RegistroEvento is 0 here, so a new record is inserted. Every time slot holds
-                ' the same FechasHoras value.
-                ObjEvent.Agregar_RegEventos(Id_RegistroEvento, ObjEmpleado.IdCliente, 0, ObjEmpleado.idSucursal, ObjEmpleado.idEmpresa, 0, ObjEmpleado.IdPersonal, FechasHoras, FechasHoras, FechasHoras, FechasHoras, FechasHoras, FechasHoras, FechasHoras, FechasHoras, Nothing, Nothing, Nothing, Nothing, 0, 0, 0, 0, 1, "", -1, "", ObjConfXML.IDPunto, Nothing, 0, 1, "")
-                ' The new id is read on cnbase2, the connection that performed the insert, before
-                ' it is closed. Closing first would lose the connection the identity belongs to.
-                Id_RegistroEvento = Mx_Def_Generales.Identity(cnbase2, Nothing)
-                Mx_Def_Generales.objSinUnico.Agregar_RegaCola(Id_RegistroEvento)
-
-                cnbase2.Close()
-
-                ' Reset after queueing, so no later handler writes into the record just created.
-                Id_RegistroEvento = 0
-
-                Retorna_MSG("EE2")
-
-                Imprimir(MSG_Impresora("EE2"), FechasHoras)
-                Fin_Marcacion()
-
-            End If
-        Else
-            ' Shows the message panel first, so no punch button is offered while this automatic
-            ' record is written.
-            Desabilita_Habilita_Todo(False)
-            Me.lblTurno.Text = "Tiene Asignado " & objturno.Nombre
-            Me.lblPersona.Text = ObjEmpleado.Nombre & " " & ObjEmpleado.APaterno & " " & ObjEmpleado.AMaterno
-            Me.lblHora.Text = FechaHora
-
-            Dim objRegevento As New MxCl_RegEventos(cnbase)
-
-            objRegevento.Fecha_Server = Mx_Def_Generales.FechaHoraReal
-            objRegevento.FechaHoraServer = Mx_Def_Generales.FechaHoraServer
-
-            Dim Fh1, Fh2, Fh3, Fh4
-
-            If objAsigna.mx10_FH1 = Nothing Then
-                Fh1 = Nothing
-            Else
-                Fh1 = CDate(objAsigna.mx10_FH1)
-            End If
-
-            If objAsigna.mx10_FH2 = Nothing Then
-                Fh2 = Nothing
-            Else
-                Fh2 = CDate(objAsigna.mx10_FH2)
-            End If
-
-            If objAsigna.mx10_FH3 = Nothing Then
-                Fh3 = Nothing
-            Else
-                Fh3 = CDate(objAsigna.mx10_FH3)
-            End If
-
-            If objAsigna.mx10_FH4 = Nothing Then
-                Fh4 = Nothing
-            Else
-                Fh4 = CDate(objAsigna.mx10_FH4)
-            End If
-
-
-            ' A new record for the assigned shift. All eight time slots take FechaHora, and the
-            ' shift times come from objAsigna.
-            objRegevento.Agregar_RegEventos(0, objAsigna.MX00_IDCLIENTE, objAsigna.MX04_ID, ObjEmpleado.idSucursal, ObjEmpleado.idEmpresa, objAsigna.mx10_ID, objAsigna.MX01_Id, FechaHora, FechaHora, FechaHora, FechaHora, FechaHora, FechaHora, FechaHora, FechaHora, Fh1, Fh2, Fh3, Fh4, 0, 0, 0, 0, 1, "", -1, "", ObjConfXML.IDPunto, Nothing, 0, 1, "")
-
-            ' Read right after the insert on the same cnbase that objRegevento uses, so the queued
-            ' id is the row just written.
-            Id_RegistroEvento = Mx_Def_Generales.Identity(cnbase, Nothing)
-
-            Mx_Def_Generales.objSinUnico.Agregar_RegaCola(Id_RegistroEvento)
-
-            Id_RegistroEvento = 0
-
-            Retorna_MSG("EE2")
-
-            Imprimir(MSG_Impresora("EE2"), FechasHoras)
-            Fin_Marcacion()
-        End If
-
-    End Sub
 
 End Class

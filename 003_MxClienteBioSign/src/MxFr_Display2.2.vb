@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Partial Public Class MxFr_Display2
-    Inherits System.Windows.Forms.Form
+    Inherits MxFr_Display3
 
 #Region "Declaraciones  Varias  : "
 

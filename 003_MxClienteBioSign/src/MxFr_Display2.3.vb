@@ -3,7 +3,7 @@ Imports PrilaVia
 Imports PrilaVia.Definiciones_Generales
 
 Partial Public Class MxFr_Display2
-    Inherits System.Windows.Forms.Form
+    Inherits MxFr_Display3
 
 #Region "Reconocimiento de Huellas y Cambio de Estado"
 

@@ -15,7 +15,7 @@ Imports System.Math
 Imports VB = Microsoft.VisualBasic
 
 Partial Public Class MxFr_Display2
-    Inherits System.Windows.Forms.Form
+    Inherits MxFr_Display3
 
 
     WithEvents TimerControlClave As System.Timers.Timer
@@ -102,5 +102,10 @@ Partial Public Class MxFr_Display2
         Private lpSecurityDescriptor As Integer
         Private bInheritHandle As Integer
     End Structure
+
+    ''' <summary>
+    ''' The port of the display's CreateFile, over this display's SECURITY_ATTRIBUTES.
+    ''' </summary>
+    Private Declare Function CreateFile Lib "kernel32" Alias "CreateFileA" (ByVal lpFileName As String, ByVal dwDesiredAccess As Integer, ByVal dwShareMode As Integer, ByRef lpSecurityAttributes As SECURITY_ATTRIBUTES, ByVal dwCreationDisposition As Integer, ByVal dwFlagsAndAttributes As Integer, ByVal hTemplateFile As Integer) As Integer
 
 End Class

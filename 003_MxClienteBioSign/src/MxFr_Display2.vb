@@ -9,7 +9,7 @@ Imports System.Threading
 #End Region
 
 Partial Public Class MxFr_Display2
-    Inherits System.Windows.Forms.Form
+    Inherits MxFr_Display3
 
 #Region " Windows Form Designer generated code "
 

@@ -15,12 +15,12 @@ Partial Public Class MxFr_Display3
 
 #Region "Objetos y Variables "
     Private objEvento As MxCl_EvntNoAsign
-    Private objpara As MxCl_Parametro
+    Protected objpara As MxCl_Parametro
     Private objAsigna As MxCl_AsignacionTurnos
     Private objturno As MxCl_Turno
     Private ObjConfXML As MxStdBioSign.MxCL_ConfXML
 
-    Private oReconocimiento As PrilaVia.Reconocimiento
+    Protected oReconocimiento As PrilaVia.Reconocimiento
     Private obx_FrmMarcacion As MxFr_MarcacionClave
 
     Private RegAsig As String
@@ -28,8 +28,8 @@ Partial Public Class MxFr_Display3
     Private FechaHoraActivado As DateTime
     Private IdPersona As Double
     Private TA As Double
-    Private Salir As Boolean
-    Private enRolando As Boolean
+    Protected Salir As Boolean
+    Protected enRolando As Boolean
 
     Public bMarcaActiva As Boolean
 
@@ -40,9 +40,6 @@ Partial Public Class MxFr_Display3
     Friend WithEvents lblTurno As System.Windows.Forms.Label
     Friend WithEvents Gr As AxGrFingerXLib.AxGrFingerXCtrl
     Friend WithEvents Ico_Actualizacion As System.Windows.Forms.NotifyIcon
-    Private WithEvents TimerHora As System.Timers.Timer
-    Private WithEvents TimerControlClave As System.Timers.Timer
-    Private WithEvents oCaptura As PrilaVia.Capturadora
 #End Region
 
 #Region "Métodos Reconocimiento "
@@ -82,7 +79,7 @@ Partial Public Class MxFr_Display3
         Template = New PrilaVia.Definiciones_Generales.TTemplate
 
         For Each Linea In Mx_Def_Generales.Huellas.Rows
-            Template.tpt = Linea.Item("MX03_HUELLA")
+            Template.tpt = Linea.Item("MX03_HUELLA") : Template.Size = Template.tpt.Length
             existe = oReconocimiento.IdentificaTemplates(Template, PuntajeRecon)
             If existe Then
                 ' Scores are grouped by person and finger under a text key such as "12,3".
@@ -186,7 +183,7 @@ Partial Public Class MxFr_Display3
         Template = New PrilaVia.Definiciones_Generales.TTemplate
 
         While reader.Read
-            Template.tpt = reader.Item("MX03_HUELLA")
+            Template.tpt = reader.Item("MX03_HUELLA") : Template.Size = Template.tpt.Length
             existe = oReconocimiento.IdentificaTemplates(Template, PuntajeRecon)
 
             ' Counts every row read, matched or not, so the log reports the size of the searched
@@ -409,7 +406,7 @@ Partial Public Class MxFr_Display3
         swicth_Paneles(Panel_Activo.Panel_Botones)
     End Sub
 
-    Private Sub mnuMarcacionClave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuMarcacionClave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuMarcacionClave.Click
         Mx_Def_Generales.FlagMarcaRut = False
         Call Apagate()
         Dim cn_BioSign As OleDbConnection
@@ -450,7 +447,7 @@ Partial Public Class MxFr_Display3
 
 #Region "Menú del ícono "
     
-    Private Sub mnitmSalir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnitmSalir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnitmSalir.Click
         ' The tray icon is hidden before closing so it does not remain in the notification area
         ' after exit.
         If Ico_Actualizacion.Visible Then
@@ -463,14 +460,14 @@ Partial Public Class MxFr_Display3
         Me.Close()
     End Sub
 
-    Private Sub mnuSelecImpresora_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuSelecImpresora_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSelecImpresora.Click
         Dim frmTickets As New MxFr_Tickets
         frmTickets.ShowDialog()
         frmTickets.Dispose()
         frmTickets = Nothing
     End Sub
     
-    Private Sub mnuForzeSin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuForzeSin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuForzeSin.Click
         Dim ConfXML As MxStdBioSign.MxCL_ConfXML
 
         ' Skipped while a synchronisation is already running. The periodic timer is stopped for
@@ -488,7 +485,7 @@ Partial Public Class MxFr_Display3
         End If
     End Sub
 
-    Private Sub mnuEnrolamiento_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuEnrolamiento_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEnrolamiento.Click
         Call ApagaTimerAccion()
         Call Reinicio_Form()
 
@@ -497,12 +494,14 @@ Partial Public Class MxFr_Display3
         Me.Opacity = 0
         Me.Visible = False
         enRolando = True
+        oCaptura.FinalizaCaptura()
         Mx_Enrolar.Enrolar(Gr)
+        oCaptura.InicializaCaptura()
         mnuForzeSin_Click(sender, e)
         enRolando = False
     End Sub
     
-    Private Sub mnuSalir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuSalir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSalir.Click
         Call ApagaTimerAccion()
         Call Reinicio_Form()
         Me.Opacity = 0
@@ -512,11 +511,11 @@ Partial Public Class MxFr_Display3
         Me.Close()
     End Sub
 
-    Private Sub ni_Ok_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ni_Ok_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ni_Ok.Click
         Call Muestrate()
     End Sub
 
-    Private Sub mnuAcerca_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuAcerca_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAcerca.Click
         Dim frmAcerca As New MxFr_AcercaDe
         frmAcerca.ShowDialog()
         frmAcerca.Dispose()
@@ -528,7 +527,7 @@ Partial Public Class MxFr_Display3
 
 #Region "Marcaciones del Dia"
     'Rutina que muestra las marcaciones almacenadas en el Log del día
-    Private Sub mnuMarcacionesDia_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuMarcacionesDia_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuMarcacionesDia.Click
         Try
             ' bMarcaActiva keeps a second daily-punches window from being opened while one is
             ' shown.
@@ -544,7 +543,7 @@ Partial Public Class MxFr_Display3
 #End Region
 
 
-    Private Sub mnuRepararBD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuRepararBD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuRepararBD.Click
         Dim ConfXML As MxStdBioSign.MxCL_ConfXML
         If Mx_Def_Generales.Existe_Ejecutable(Mx_Def_Generales.DirWork, "MxReparador.exe") Then
 

@@ -29,19 +29,16 @@ Partial Public Class MxFr_Display3
     ''' LPTPORT  pasar a valor XML
     ''' </summary>
     ''' <remarks></remarks>
-    Private lapso_VerBandera As Long
+    Protected lapso_VerBandera As Long
 
     '++++++++++++++
     Public Const GENERIC_WRITE = &H40000000
-    Private LPTPORT As String
-    Private hPort As Integer
-    Private retval As Integer
+    Protected LPTPORT As String
+    Protected hPort As Integer
+    Protected retval As Integer
     '++++++++++++++
 
-    Private FechaHoraActivado As DateTime
-    Private Salir As Boolean
 
-    Friend WithEvents lblTurno As System.Windows.Forms.Label
 
     Public Structure SECURITY_ATTRIBUTES
         Private nLength As Integer
@@ -233,8 +230,8 @@ Partial Public Class MxFr_Display3
 
     End Sub
 
-    Private VariableAux As String
-    Private ValorAux As String
+    Protected VariableAux As String
+    Protected ValorAux As String
 
     Private Sub PrintDocument1_Print(ByVal sender As Object, ByVal e As PrintPageEventArgs)
 
@@ -309,8 +306,6 @@ Partial Public Class MxFr_Display3
 
     End Function
 
-    Private obx_FrmMarcacion As MxFr_MarcacionClave
-    Public bMarcaActiva As Boolean
 
 #Region " Windows Form Designer generated code "
 
@@ -318,7 +313,7 @@ Partial Public Class MxFr_Display3
 #End Region
 
 
-    Private Sub MxFr_Display_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub MxFr_Display_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
 
         'Esta formula fue encontrada
         'en el siguiente sitio:
@@ -333,11 +328,11 @@ Partial Public Class MxFr_Display3
         End If
     End Sub
 
-    Private Sub Ico_Actualizacion_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Ico_Actualizacion_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Ico_Actualizacion.Click
         Main.oProcesos.frmActualizador.Show()
     End Sub
 
-    Const WM_QUERYENDSESSION As Int32 = &H11 'Valor para detectar que el sistema quiere apagar o reiniciar
+    Protected Const WM_QUERYENDSESSION As Int32 = &H11 'Valor para detectar que el sistema quiere apagar o reiniciar
 
     'Sobrecargamos la función del sistema que recibe los mensajes
     'de windows
@@ -388,9 +383,9 @@ Partial Public Class MxFr_Display3
         End Set
     End Property
 
-    Private m_SystemShutdown As Boolean
+    Protected m_SystemShutdown As Boolean
 
-    Private Sub MxFr_Display_Activated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MxFr_Display_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
 
         Try
             ' This drops any marking form still held when the display comes back to the front;
@@ -415,10 +410,11 @@ Partial Public Class MxFr_Display3
         TimerControlClave.Enabled = False
         TimerControlClave.Stop()
         FlagMarcaRut = False
+        oCaptura.InicializaCaptura()
 
     End Sub
 
-    Private Sub ptbMarcaClave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ptbMarcaClave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ptbMarcaClave.Click
 
         FlagMarcaRut = False
 

@@ -9,15 +9,47 @@ Partial Public Class MxFr_Display3
     ''' These System.Timers timers raise Elapsed on a thread-pool thread unless
     ''' SynchronizingObject is set, so control updates must be marshalled.
     ''' </summary>
-    Private WithEvents TmrVerificaBandera As Timers.Timer
-    Private WithEvents TimerHora As Timers.Timer
+    Protected WithEvents TmrVerificaBandera As Timers.Timer
+    Protected WithEvents TimerHora As Timers.Timer
     Private WithEvents TimerAccion As Timers.Timer
     Private WithEvents TimerControlClave As Timers.Timer
     Private WithEvents Timer_VentanaHuella As Timers.Timer
 
     Private WithEvents oCaptura As PrilaVia.Capturadora
 
+    Private components As System.ComponentModel.IContainer
+    Friend WithEvents lblNTurno, lblNPersona As System.Windows.Forms.Label
+    Friend WithEvents PnlBtn, pnlMsg, pnlHuella As System.Windows.Forms.Panel
+    Friend WithEvents btnMarcacion As System.Windows.Forms.Button
+    Friend WithEvents ni_Ok, ni_Error, ni_Licencia, ni_conexion, Ico_Sincro As System.Windows.Forms.NotifyIcon
+    Friend WithEvents MenuApp, CtmMenuError As System.Windows.Forms.ContextMenu
+    Friend WithEvents mnuMarcacionClave, mnuMarcacionesDia, mnuEnrolamiento, mnuRepararBD, mnuForzeSin, mnuSelecImpresora, mnuAcerca, mnuSalir, mnitmSalir As System.Windows.Forms.MenuItem
+    Friend WithEvents ptbApagate, ptbMarcaClave, pbPrimera, PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents IconosBarraTareas, ImgLitBotones, ImgListPcs, ImgListBotons As System.Windows.Forms.ImageList
+
 #End Region
+
+    ''' <summary>
+    ''' Builds the window, its timers (the form is their SynchronizingObject, so Elapsed runs on
+    ''' its thread) and the reader's capture and recognition over Gr.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+        InitializeComponent()
+        TimerHora = New Timers.Timer(1000) With {.SynchronizingObject = Me}
+        TimerAccion = New Timers.Timer(5000) With {.SynchronizingObject = Me, .AutoReset = False}
+        TimerControlClave = New Timers.Timer(1000) With {.SynchronizingObject = Me}
+        Timer_VentanaHuella = New Timers.Timer(3000) With {.SynchronizingObject = Me, .AutoReset = False}
+        TmrVerificaBandera = New Timers.Timer With {.SynchronizingObject = Me}
+        lapso_VerBandera = 2000
+        oCaptura = New PrilaVia.Capturadora(Gr)
+        oReconocimiento = New PrilaVia.Reconocimiento(Gr)
+    End Sub
+
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then components.Dispose()
+        MyBase.Dispose(disposing)
+    End Sub
 
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
