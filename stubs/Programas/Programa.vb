@@ -1,0 +1,40 @@
+' Stand-in for the product's other programs that the client launches (they are not rebuilt); the
+' role is the name it runs under:
+'   MxReparador.exe [SILENCIO|SECUENCIA]  rebuilds the local database (BD\ZendaLor_Cliente.mdb)
+'       from the shipped schema, keeping the old file as .REP; the next sync fills it again.
+'   RunAppBioSign.exe -Run  starts the client (MxClienteBioSign.exe beside it) again once the
+'       running one has exited.
+'   InstallClienteBioSign.exe <folder> <program> <version>  records in the client's Log.txt that
+'       it ran; it runs alone from Update\<version>\, two folders below the client.
+Imports System.Reflection
+
+Module Programa
+
+    Sub Main(ByVal Argumentos As String())
+        Dim Carpeta As String = AppDomain.CurrentDomain.BaseDirectory
+        Select Case Path.GetFileNameWithoutExtension(Assembly.GetEntryAssembly().Location).ToUpper()
+            Case "MXREPARADOR"
+                Reparar(Carpeta)
+            Case "RUNAPPBIOSIGN"
+                Dim Limite As Date = Now.AddSeconds(30)
+                While Process.GetProcessesByName("MxClienteBioSign").Length > 0 AndAlso Now < Limite
+                    Threading.Thread.Sleep(500)
+                End While
+                Process.Start(New ProcessStartInfo(Path.Combine(Carpeta, "MxClienteBioSign.exe")) With {.WorkingDirectory = Carpeta, .UseShellExecute = False})
+            Case "INSTALLCLIENTEBIOSIGN"
+                Dim Log As String = Path.Combine(Carpeta, "..", "..", "Log")
+                Directory.CreateDirectory(Log)
+                File.AppendAllText(Path.Combine(Log, "Log.txt"), Now.ToString & ": Instalador ejecutado: " & String.Join(" ", Argumentos) & Environment.NewLine)
+        End Select
+    End Sub
+
+    Private Sub Reparar(ByVal Carpeta As String)
+        Dim Base As String = Path.Combine(Carpeta, "BD", "ZendaLor_Cliente.mdb")
+        If File.Exists(Base) Then
+            File.Copy(Base, Base & ".REP", True)
+            File.Delete(Base)
+        End If
+        Jet.Esquema.EjecutarScripts(Base, Path.Combine(Carpeta, "BD", "ZendaLor_Cliente.sql"))
+    End Sub
+
+End Module
