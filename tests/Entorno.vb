@@ -20,7 +20,7 @@ Public Module Entorno
     ''' </summary>
     Public Function NuevoId() As Integer
         Siguiente += 100
-        Return Siguiente + Process.GetCurrentProcess().Id * 10000
+        Return Siguiente + (Process.GetCurrentProcess().Id Mod 10000) * 10000
     End Function
 
     Private ReadOnly Property Carpeta As String

@@ -23,7 +23,7 @@ Public Module Lector
     Public Function ImagenHuella(ByVal Dedo As Integer, ByVal Muestra As Integer) As Bitmap
         Dim Imagen As New Bitmap(160, 200)
         Dim Forma As New Random(Dedo)
-        Dim Ruido As New Random(Dedo * 1000 + Muestra)
+        Dim Ruido As New Random(Dedo Xor (Muestra * 65537))
         Using Lienzo As Graphics = Graphics.FromImage(Imagen)
             Lienzo.Clear(Color.White)
             For i As Integer = 1 To 25
