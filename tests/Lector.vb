@@ -87,6 +87,69 @@ Public Module Lector
         End Try
     End Function
 
+    ''' <summary>
+    ''' A step that puts the finger on the sensor while the capture dialog is open, once the
+    ''' previous image was consumed.
+    ''' </summary>
+    Public Function Soltar(ByVal Dedo As Integer, ByVal Muestra As Integer) As Func(Of Boolean)
+        Return Function()
+                   If Directory.Exists(AxGrFingerXCtrl.CarpetaLector) AndAlso Directory.GetFiles(AxGrFingerXCtrl.CarpetaLector).Length > 0 Then Return False
+                   If Abierta(Of PrilaVia.frmCaptura)() Is Nothing Then Return False
+                   PonerDedo(Dedo, Muestra)
+                   Return True
+               End Function
+    End Function
+
+    ''' <summary>
+    ''' A step that presses a button of the open form F once it is enabled (and the reader's
+    ''' folder is empty).
+    ''' </summary>
+    Public Function Pulsar(Of F As System.Windows.Forms.Form)(ByVal Boton As Func(Of F, System.Windows.Forms.Control)) As Func(Of Boolean)
+        Return Function()
+                   Dim Ventana As F = Abierta(Of F)()
+                   If Ventana Is Nothing OrElse (Directory.Exists(AxGrFingerXCtrl.CarpetaLector) AndAlso Directory.GetFiles(AxGrFingerXCtrl.CarpetaLector).Length > 0) OrElse Not Boton(Ventana).Enabled Then Return False
+                   Ventana.BeginInvoke(New Action(AddressOf CType(Boton(Ventana), System.Windows.Forms.Button).PerformClick))
+                   Return True
+               End Function
+    End Function
+
+    ''' <summary>
+    ''' A step that runs Accion on the open form F, after the step (a step must not wait in the
+    ''' modal windows that its action opens).
+    ''' </summary>
+    Public Function EnVentana(Of F As System.Windows.Forms.Form)(ByVal Accion As Action(Of F)) As Func(Of Boolean)
+        Return Function()
+                   Dim Ventana As F = Abierta(Of F)()
+                   If Ventana Is Nothing Then Return False
+                   Ventana.BeginInvoke(New Action(Sub() Accion(Ventana)))
+                   Return True
+               End Function
+    End Function
+
+    Public Mensajes As New List(Of String)
+
+    ''' <summary>
+    ''' A step that answers the open message box (its text goes to Mensajes).
+    ''' </summary>
+    Public Function Responder(Optional ByVal Respuesta As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.OK) As Func(Of Boolean)
+        Return Function()
+                   Dim Caja As System.Windows.Forms.Form = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().FirstOrDefault(Function(v) v.GetType().Name = "MessageBoxForm" AndAlso v.Visible)
+                   If Caja Is Nothing Then Return False
+                   Dim Campo = Function(Nombre As String) Caja.GetType().GetField(Nombre, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Caja)
+                   Mensajes.Add(CStr(Campo("msgbox_text")))
+                   Dim Elegido As System.Windows.Forms.Button = CType(Campo("buttons"), System.Windows.Forms.Button()).First(Function(b) b IsNot Nothing AndAlso b.Text.Replace("&", "") = Respuesta.ToString())
+                   Caja.BeginInvoke(New Action(AddressOf Elegido.PerformClick))
+                   Return True
+               End Function
+    End Function
+
+    ''' <summary>
+    ''' A valid RUT with that body.
+    ''' </summary>
+    Public Function Rut(ByVal Cuerpo As Long) As String
+        Return Cuerpo & "-" & "0123456789K".First(Function(d) New MxStdBioSign.MxCl_Validar("", "").Valida_Rut(CStr(Cuerpo), CStr(d)))
+    End Function
+
     Public Function Abierta(Of F As System.Windows.Forms.Form)() As F
         Return System.Windows.Forms.Application.OpenForms.OfType(Of F)().FirstOrDefault()
     End Function

@@ -25,30 +25,11 @@ End Class
 
 Public Class CapturaTests
 
-    Private Function Soltar(ByVal Dedo As Integer, ByVal Muestra As Integer) As Func(Of Boolean)
-        Return Function()
-                   ' The next finger goes on the sensor once the previous image was consumed.
-                   If Directory.Exists(AxGrFingerXLib.AxGrFingerXCtrl.CarpetaLector) AndAlso Directory.GetFiles(AxGrFingerXLib.AxGrFingerXCtrl.CarpetaLector).Length > 0 Then Return False
-                   If Abierta(Of frmCaptura)() Is Nothing Then Return False
-                   PonerDedo(Dedo, Muestra)
-                   Return True
-               End Function
-    End Function
-
-    Private Function Pulsar(ByVal Boton As Func(Of frmCaptura, System.Windows.Forms.Button)) As Func(Of Boolean)
-        Return Function()
-                   Dim Dialogo As frmCaptura = Abierta(Of frmCaptura)()
-                   If Dialogo Is Nothing OrElse Directory.GetFiles(AxGrFingerXLib.AxGrFingerXCtrl.CarpetaLector).Length > 0 OrElse Not Boton(Dialogo).Enabled Then Return False
-                   Boton(Dialogo).PerformClick()
-                   Return True
-               End Function
-    End Function
-
     <Fact>
     Public Sub CapturaHuellas_GuardaTresMuestrasDelMismoDedoEnOrden()
         Dim Sensor = NuevoLector()
         Dim Huellas = ConPasos(Function() Captura.CapturaHuellas(3, Sensor),
-                               Soltar(1, 1), Soltar(2, 1), Soltar(1, 2), Soltar(1, 3), Pulsar(Function(d) d.btnAceptar))
+                               Soltar(1, 1), Soltar(2, 1), Soltar(1, 2), Soltar(1, 3), Pulsar(Of frmCaptura)(Function(d) d.btnAceptar))
         Assert.NotNull(Huellas)
         Assert.Equal(3, Huellas.Length)
         For i As Integer = 0 To 2
@@ -60,7 +41,7 @@ Public Class CapturaTests
     <Fact>
     Public Sub CapturaHuellas_CanceladaDevuelveNothing()
         Dim Sensor = NuevoLector()
-        Dim Huellas = ConPasos(Function() Captura.CapturaHuellas(3, Sensor), Soltar(1, 1), Pulsar(Function(d) d.btnCancelar))
+        Dim Huellas = ConPasos(Function() Captura.CapturaHuellas(3, Sensor), Soltar(1, 1), Pulsar(Of frmCaptura)(Function(d) d.btnCancelar))
         Assert.Null(Huellas)
     End Sub
 

@@ -48,7 +48,7 @@ Public Class MxCL_Personal
                 Dim Datos As DataSet = Servicio.BuscaDatos_Persona(IdPersona, NumPunto, PassCliente)
                 If Datos.Tables("MX01_PERSONAL").Rows.Count > 0 Then Cargar(Datos.Tables("MX01_PERSONAL").Rows(0))
                 For Each Fila As DataRow In Datos.Tables("MX03_HUELLA").Rows
-                    Huellas.Add(New MxCl_Huella With {.IdHuella = CLng(Fila("MX03_ID")), .IdPersonal = IdPersona, .IdDedo = CLng(Fila("MX03_IDDEDO")), .IdCRC32 = CLng(Fila("MX03_CRC32")), .IdCliente = IdCliente})
+                    Huellas.Add(New MxCl_Huella With {.IdHuella = CLng(Fila("MX03_ID")), .IdPersonal = IdPersona, .IdDedo = CLng(Fila("MX03_IDDEDO")), .IdCRC32 = CLng(Val(Texto(Fila("MX03_CRC32")))), .IdCliente = IdCliente})
                 Next
                 Exit For
             Catch ex As Exception

@@ -84,13 +84,18 @@ Public Module Programa
         If TypeOf Valor Is Boolean Then Return XmlConvert.ToString(CBool(Valor))
         If TypeOf Valor Is Date Then Return XmlConvert.ToString(CDate(Valor), XmlDateTimeSerializationMode.Local)
         If TypeOf Valor Is DataSet Then
-            Dim Datos As DataSet = CType(Valor, DataSet)
-            Dim Escritor As New StringWriter
-            Using Xml As XmlWriter = XmlWriter.Create(Escritor, New XmlWriterSettings With {.OmitXmlDeclaration = True, .ConformanceLevel = ConformanceLevel.Fragment})
-                Datos.WriteXmlSchema(Xml)
-                Datos.WriteXml(Xml, XmlWriteMode.DiffGram)
-            End Using
-            Return Escritor.ToString()
+            ' The schema, then the diffgram: each its own document, without declaration.
+            Dim Partes As New List(Of String)
+            For Each Parte As Action(Of XmlWriter) In {New Action(Of XmlWriter)(AddressOf CType(Valor, DataSet).WriteXmlSchema), Sub(x) CType(Valor, DataSet).WriteXml(x, XmlWriteMode.DiffGram)}
+                Dim Escritor As New StringWriter
+                Using Xml As XmlWriter = XmlWriter.Create(Escritor, New XmlWriterSettings With {.OmitXmlDeclaration = True})
+                    Parte(Xml)
+                End Using
+                Partes.Add(Escritor.ToString())
+            Next
+            ' The data set's elements have no namespace, unlike the element around them.
+            Dim Nombre As String = CType(Valor, DataSet).DataSetName
+            Return Partes(0) & New Text.RegularExpressions.Regex("<" & Nombre & "(?=[ />])").Replace(Partes(1), "<" & Nombre & " xmlns=""""", 1)
         End If
         Return System.Security.SecurityElement.Escape(Convert.ToString(Valor, Globalization.CultureInfo.InvariantCulture))
     End Function
