@@ -72,4 +72,13 @@ Public Class DisplayTests
         Assert.Equal(0, EnPunto("SELECT * FROM MX13_REG_EVENTO").Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub Tolerancia_DeLaConfiguracionEsElUmbral()
+        Abrir()
+        EjecutarEnPunto("INSERT INTO MX18_CONFIGURACION (MX18_ID, MX18_TOLERANCIA) VALUES (1,101)")
+        Main.oProcesos.ActualizarTolerancia()
+        Assert.Equal(101L, G.Tolerancia)
+        Assert.Equal("Huella no reconocida, intente nuevamente", Leer(Id + 1, 8.05))
+    End Sub
+
 End Class

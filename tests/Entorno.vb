@@ -1,4 +1,3 @@
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports G = MxClienteBioSign.Mx_Def_Generales
 
@@ -33,18 +32,10 @@ Public Module Entorno
         If Servidor IsNot Nothing Then Exit Sub
         Process.Start(New ProcessStartInfo("bash", "certificado.sh " & Puerto & " " & (Puerto + 1)) With {.WorkingDirectory = Carpeta, .UseShellExecute = False}).WaitForExit()
         Almacen = Path.Combine(Path.GetTempPath(), "servidor-" & Guid.NewGuid().ToString("N") & ".db")
-        Servidor = Process.Start(New ProcessStartInfo("mono", "Servidor.exe " & Almacen & " - " & Puerto & " " & (Puerto + 1)) With {.WorkingDirectory = Carpeta, .UseShellExecute = False})
+        Servidor = Process.Start(New ProcessStartInfo("mono", "Servidor.exe " & Almacen & " - " & Puerto & " " & (Puerto + 1)) With {.WorkingDirectory = Carpeta, .UseShellExecute = False, .RedirectStandardOutput = True})
         AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Servidor.Kill()
-        Dim Limite As Date = Now.AddSeconds(30)
-        While Now < Limite
-            Try
-                Using Prueba As New TcpClient("localhost", Puerto)
-                    Exit Sub
-                End Using
-            Catch ex As SocketException
-                Threading.Thread.Sleep(300)
-            End Try
-        End While
+        ' It says so once it listens; it ends at once when a port is taken.
+        Assert.StartsWith("Servidor escuchando", Servidor.StandardOutput.ReadLine())
     End Sub
 
     ''' <summary>

@@ -65,6 +65,8 @@ Public MustInherit Class PantallaBase
         If Display IsNot Nothing Then
             Display.mnuSalir.PerformClick()
         End If
+        ' The punches' immediate upload ends before the next test points the globals elsewhere.
+        Esperar(Function() Not G.FlagMiniSincronizando AndAlso EnPunto("SELECT MX13_ID FROM MX13_REG_EVENTO WHERE ID_SERVIDOR IS NULL").Rows.Count = 0, 5)
     End Sub
 
 End Class

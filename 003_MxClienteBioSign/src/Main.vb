@@ -139,6 +139,7 @@ Module Main
         THoraControl.Start()
 
         IdCliente = MxCl_ConfXML_1.IDCliente
+        TraerPassCliente()
 
         Dim logMsg As String = String.Empty
         DescargarLicenciaLector(MxCl_ConfXML_1.IDPunto, logMsg)
@@ -298,6 +299,7 @@ Module Main
             End Try
 
             oProcesos = New MxCl_Procesos
+            THoraControl.SynchronizingObject = oProcesos.frmActualizador
 
             oProcesos.FechasdeProceso()
 

@@ -22,6 +22,8 @@ Public Class MxCl_Procesos
         Me.TimerProceso = New System.Timers.Timer(SegundosparaSincronizar() * 1000)
         Me.frmActualizador.Show()
         Me.frmActualizador.Hide()
+        Me.TimerProceso.SynchronizingObject = Me.frmActualizador
+        Me.TimerApagadoActualizador.SynchronizingObject = Me.frmActualizador
 
     End Sub
 

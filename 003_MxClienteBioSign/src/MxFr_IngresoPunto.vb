@@ -2,7 +2,6 @@ Public Class MxFr_IngresoPunto
     Inherits System.Windows.Forms.Form
 
     Private WithEvents oCaptura As PrilaVia.Capturadora
-    Private IDLector As String
     Private URLPunto As String = "/WebService/MxWs_Personal.asmx"
     Private URLLicencia As String = "/WebService/MxWs_LicenciaLector.asmx"
     Private Salir As Boolean = False
@@ -10,20 +9,22 @@ Public Class MxFr_IngresoPunto
 
     Private Sub MxFr_IngresoPunto_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.PanelMsg.BackgroundImage = Me.ImageListPaneles.Images(0)
+        oCaptura = New PrilaVia.Capturadora(Gr)
+        oCaptura.InicializaCaptura()
     End Sub
 
     ''' <summary>
-    ''' IDLector holds the sensor name only while the reader is active and is empty otherwise.
+    ''' IDSensor holds the sensor name only while the reader is active and is empty otherwise.
     ''' </summary>
     Private Sub oCaptura_SensorActidado(ByVal Estado As Boolean) Handles oCaptura.SensorActidado
         If Not Estado Then
             Me.PanelMsg.Visible = True
             Me.PanelDatos.Visible = False
-            IDLector = ""
+            IDSensor = ""
         Else
             Me.PanelMsg.Visible = False
             Me.PanelDatos.Visible = True
-            IDLector = Me.oCaptura.SensorNombre
+            IDSensor = Me.oCaptura.SensorNombre
         End If
     End Sub
 

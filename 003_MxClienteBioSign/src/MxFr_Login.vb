@@ -59,7 +59,8 @@ Partial Public Class MxFr_Login
 
             ObjValidar = New MxStdBioSign.MxCl_Validar(NumPunto, PassCliente)
             ObjValidar.urlBaseZendaLor = VarDireccion & HttpServer & "/webservice/wsmxbiox_30.asmx"
-            resp = ObjValidar.Validar_UsuarioServidor(IDCliente, Rut, txtPassword.Text)
+            Dim Codigo As Integer = ObjValidar.Validar_UsuarioServidor(IDCliente, Rut, txtPassword.Text)
+            resp = (Codigo = MxStdBioSign.MxCl_Validar.USUARIO_VALIDO)
 
             ' The profile is checked before the server answer, so any profile outside this list is
             ' refused even when the password was accepted.
@@ -73,7 +74,7 @@ Partial Public Class MxFr_Login
                         Accion = 2
                         MsgBox("Usuario no valido!!!", MsgBoxStyle.OkOnly, "BioSign - Autenticacion")
                     End If
-                    If ObjValidar.Validar_UsuarioServidor(IDCliente, Rut, txtPassword.Text) = 3 Then
+                    If Codigo = MxStdBioSign.MxCl_Validar.SIN_CONEXION Then
                         Accion = 2
                         MsgBox("Existe problema con su conexion a Internet", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "BioSign - Autenticacion")
                     End If

@@ -11,7 +11,7 @@ Imports System.Reflection
 Module Programa
 
     Sub Main(ByVal Argumentos As String())
-        Dim Carpeta As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim Carpeta As String = Path.GetDirectoryName(Assembly.GetEntryAssembly().Location)
         Select Case Path.GetFileNameWithoutExtension(Assembly.GetEntryAssembly().Location).ToUpper()
             Case "MXREPARADOR"
                 Reparar(Carpeta)

@@ -1,0 +1,129 @@
+Imports MxClienteBioSign
+Imports G = MxClienteBioSign.Mx_Def_Generales
+
+''' <summary>
+''' The start (Main) up to the licence gate. Main takes its folder from the program's path, so it
+''' runs as the program, from a copy of the build; the registration form is typed in with xdotool.
+''' </summary>
+Public Class InicioTests
+    Implements IDisposable
+
+    Private Cliente As Process
+    Private App As String
+
+    ''' <summary>
+    ''' The program in a folder of its own, with this configuration (and backups, when given).
+    ''' </summary>
+    Private Sub Iniciar(ByVal Configuracion As String, Optional ByVal Respaldo As String = Nothing)
+        IniciarServidor()
+        App = Path.Combine(Path.GetTempPath(), "cliente-" & Guid.NewGuid().ToString("N"))
+        For Each Archivo As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*", SearchOption.AllDirectories)
+            Dim Destino As String = Path.Combine(App, Archivo.Substring(AppDomain.CurrentDomain.BaseDirectory.Length).TrimStart(Path.DirectorySeparatorChar))
+            Directory.CreateDirectory(Path.GetDirectoryName(Destino))
+            File.Copy(Archivo, Destino)
+        Next
+        File.WriteAllText(Path.Combine(App, "Config", "ConfXML.xml"), Configuracion)
+        If Respaldo IsNot Nothing Then File.WriteAllText(Path.Combine(App, "CfgBck.mx"), Respaldo)
+        Cliente = Process.Start(New ProcessStartInfo("mono", "MxClienteBioSign.exe") With {.WorkingDirectory = App, .UseShellExecute = False})
+    End Sub
+
+    Private Function Configuracion(ByVal Punto As String, ByVal Cliente As String) As String
+        Return "<?xml version=""1.0"" encoding=""utf-8""?><DATASET><HTTP1>localhost:" & Puerto & "</HTTP1><HTTP2>localhost:" & Puerto & "</HTTP2><HTTP3>localhost:" & Puerto & "</HTTP3><HTTP4>localhost:" & Puerto &
+               "</HTTP4><IDCLIENTE>" & Cliente & "</IDCLIENTE><IDPUNTO>" & Punto & "</IDPUNTO><NEWVERSION /><IMPRESORA /><SOLOVERIFICA>0</SOLOVERIFICA><SHOWDIALOGSYNC>0</SHOWDIALOGSYNC></DATASET>"
+    End Function
+
+    Private Function Log() As String
+        Dim Archivo As String = Path.Combine(App, "Log", "Log.txt")
+        Return If(File.Exists(Archivo), File.ReadAllText(Archivo), "")
+    End Function
+
+    Private Function Xdotool(ByVal Argumentos As String) As String
+        Dim Orden As Process = Process.Start(New ProcessStartInfo("xdotool", Argumentos) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim Salida As String = Orden.StandardOutput.ReadToEnd()
+        Orden.WaitForExit()
+        Return Salida.Trim()
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Cliente IsNot Nothing AndAlso Not Cliente.HasExited Then Cliente.Kill()
+    End Sub
+
+    <Fact>
+    Public Sub ConfiguracionDanada_SeRestauraDesdeElRespaldo()
+        Dim Id As Integer = NuevoId()
+        Sembrar("INSERT INTO PUNTO (ID, IDCLIENTE, IDSUCURSAL) VALUES (?,?,1)", Id, Id)
+        Iniciar("<DATASET><HTTP1>", Configuracion(CStr(Id), CStr(Id)))
+        Assert.True(Esperar(Function() Log().Contains("Se inicio la Aplicación"), 60))
+        Assert.Contains("Inicio restauracion de archivo de configuracion.", Log())
+        Assert.Equal(CStr(Id), New MxStdBioSign.MxCL_ConfXML(Path.Combine(App, "Config", "ConfXML.xml")).ExtraerValoresXML(Path.Combine(App, "Config", "ConfXML.xml"), "IDPUNTO"))
+    End Sub
+
+    <Fact>
+    Public Sub SinRespaldoUtil_ElInicioSeDetiene()
+        Iniciar("<DATASET><HTTP1>", "<DATASET><HTTP1>x</HTTP1></DATASET>")
+        Assert.True(Esperar(Function() Log().Contains("Archivos de backup dañados."), 60))
+        Assert.DoesNotContain("Se inicio la Aplicación", Log())
+    End Sub
+
+    <Fact>
+    Public Sub Registro_PuntoConocidoGuardaConfiguracionYRespaldos()
+        Dim Id As Integer = NuevoId()
+        Sembrar("INSERT INTO PUNTO (ID, IDCLIENTE, IDSUCURSAL) VALUES (?,?,1)", Id, Id + 5)
+        Iniciar(Configuracion("", ""))
+        Dim Ventana As String = ""
+        Assert.True(Esperar(Function()
+                                Ventana = Xdotool("search --name ""Ingrese los Datos""")
+                                Return Ventana <> ""
+                            End Function, 60))
+        Threading.Thread.Sleep(1000)
+        Xdotool("windowfocus --sync " & Ventana.Split(CChar(vbLf))(0))
+        Xdotool("type " & Id)
+        Xdotool("key Tab space")
+        Dim Conf As String = Path.Combine(App, "Config", "ConfXML.xml")
+        Assert.True(Esperar(Function() File.ReadAllText(Path.Combine(App, "BD", "campfix.mx")).Contains("<IDPUNTO>" & Id & "</IDPUNTO>"), 60))
+        Assert.Contains("<IDCLIENTE>" & (Id + 5) & "</IDCLIENTE>", File.ReadAllText(Conf))
+        Assert.Contains("<IDPUNTO>" & Id & "</IDPUNTO>", File.ReadAllText(Conf))
+        Assert.Contains("<IDPUNTO>" & Id & "</IDPUNTO>", File.ReadAllText(Path.Combine(App, "CfgBck.mx")))
+    End Sub
+
+    <Fact>
+    Public Sub Registro_PuntoDesconocidoMuestraElErrorYNoEscribe()
+        Dim Id As Integer = NuevoId()
+        NuevoPunto(Id, Id)
+        Dim Antes As String = File.ReadAllText(G.FileConf)
+        G.IdCliente = 0
+        Dim Registro As New MxFr_IngresoPunto
+        Registro.Show()
+        Assert.True(Esperar(Function() Registro.PanelDatos.Visible))
+        Registro.TextBoxPunto.Text = CStr(Id + 99)
+        Registro.btnAceptar.PerformClick()
+        Assert.True(Registro.LabelError.Visible)
+        Assert.Equal(Antes, File.ReadAllText(G.FileConf))
+        Assert.False(File.Exists(G.FileConfBck))
+        ' The form ends the program when it closes: its reader is stopped and it is left hidden.
+        Registro.Controls.OfType(Of AxGrFingerXLib.AxGrFingerXCtrl)().First().CapFinalize()
+        Registro.Hide()
+    End Sub
+
+    <Fact>
+    Public Sub PuntoEsValido_SoloConPuntoYClienteNumericos()
+        Dim Id As Integer = NuevoId()
+        NuevoPunto(Id, Id)
+        Assert.True(G.PuntoEsValido())
+        For Each Malo As String In {"", "abc"}
+            File.WriteAllText(G.FileConf, Configuracion(Malo, "3"))
+            Assert.False(G.PuntoEsValido())
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Licencia_ElServidorLaRechazaConSuMensaje()
+        Dim Id As Integer = NuevoId()
+        NuevoPunto(Id, Id)
+        Dim Mensaje As String = ""
+        Assert.False(G.DescargarLicenciaLector(Id, Mensaje))
+        Assert.Equal("ERROR - No se encontro un archivo de licencia para este lector.", Mensaje)
+        Assert.False(File.Exists(Path.Combine(G.DirWork, "GrFingerLicenseAgreement.txt")))
+    End Sub
+
+End Class
