@@ -43,14 +43,7 @@ Public Module Entorno
     ''' </summary>
     Public Sub Sembrar(ByVal Sql As String, ByVal ParamArray Valores As Object())
         IniciarServidor()
-        Using Conexion As New OleDb.OleDbConnection("Data Source=" & Almacen)
-            Conexion.Open()
-            Dim Comando As New OleDb.OleDbCommand(Sql, Conexion)
-            For Each Valor As Object In Valores
-                Comando.Parameters.Add("?", Valor)
-            Next
-            Comando.ExecuteNonQuery()
-        End Using
+        Ejecutar("Data Source=" & Almacen, Sql, Valores)
     End Sub
 
     Public Function EnServidor(ByVal Sql As String, ByVal ParamArray Valores As Object()) As DataTable
@@ -74,7 +67,11 @@ Public Module Entorno
     End Function
 
     Public Sub EjecutarEnPunto(ByVal Sql As String, ByVal ParamArray Valores As Object())
-        Using Conexion As New OleDb.OleDbConnection(G.strCon)
+        Ejecutar(G.strCon, Sql, Valores)
+    End Sub
+
+    Private Sub Ejecutar(ByVal Cadena As String, ByVal Sql As String, ByVal Valores As Object())
+        Using Conexion As New OleDb.OleDbConnection(Cadena)
             Conexion.Open()
             Dim Comando As New OleDb.OleDbCommand(Sql, Conexion)
             For Each Valor As Object In Valores
