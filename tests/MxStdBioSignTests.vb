@@ -42,6 +42,13 @@ Public Class MxStdBioSignTests
     End Sub
 
     <Fact>
+    Public Sub ZonaHoraria_LeeLaFechaQueEscribeFecha_Str()
+        Dim Fecha As New Date(2026, 12, 15, 23, 59, 58)
+        Dim Texto As String = MxClienteBioSign.MxMd_Funciones.Fecha_Str(Fecha)
+        Assert.Equal(Fecha, MxCl_ZonaHoraria.DataSet_FechaHora(MxCl_ZonaHoraria.AjustarValoresFechaHora(Texto)))
+    End Sub
+
+    <Fact>
     Public Sub ValidaRut_CompruebaElDigitoVerificador()
         Dim Validar As New MxCl_Validar("1", "clave")
         Assert.True(Validar.Valida_Rut("12345678", "5"))
