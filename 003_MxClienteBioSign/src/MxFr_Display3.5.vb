@@ -295,11 +295,31 @@ Partial Public Class MxFr_Display3
             objRegevento.Fecha_Server = Mx_Def_Generales.FechaHoraReal
             objRegevento.FechaHoraServer = Mx_Def_Generales.FechaHoraServer
 
-            ' An empty shift time stays Nothing.
-            Dim Fh1 As Object = If(objAsigna.mx10_FH1 = Nothing, Nothing, CObj(CDate(objAsigna.mx10_FH1)))
-            Dim Fh2 As Object = If(objAsigna.mx10_FH2 = Nothing, Nothing, CObj(CDate(objAsigna.mx10_FH2)))
-            Dim Fh3 As Object = If(objAsigna.mx10_FH3 = Nothing, Nothing, CObj(CDate(objAsigna.mx10_FH3)))
-            Dim Fh4 As Object = If(objAsigna.mx10_FH4 = Nothing, Nothing, CObj(CDate(objAsigna.mx10_FH4)))
+            Dim Fh1, Fh2, Fh3, Fh4
+
+            If objAsigna.mx10_FH1 = Nothing Then
+                Fh1 = Nothing
+            Else
+                Fh1 = CDate(objAsigna.mx10_FH1)
+            End If
+
+            If objAsigna.mx10_FH2 = Nothing Then
+                Fh2 = Nothing
+            Else
+                Fh2 = CDate(objAsigna.mx10_FH2)
+            End If
+
+            If objAsigna.mx10_FH3 = Nothing Then
+                Fh3 = Nothing
+            Else
+                Fh3 = CDate(objAsigna.mx10_FH3)
+            End If
+
+            If objAsigna.mx10_FH4 = Nothing Then
+                Fh4 = Nothing
+            Else
+                Fh4 = CDate(objAsigna.mx10_FH4)
+            End If
 
 
             ' A new record for the assigned shift. All eight time slots take FechaHora, and the
