@@ -18,15 +18,16 @@ Namespace MxStdBioSign
         Public ShowDialogSync As String = ""
 
         Public Sub New(ByVal RutaArchivoXML As String)
+            Dim Documento As XmlDocument = Cargar(RutaArchivoXML)
             For i As Integer = 1 To 4
-                Dim host As String = ExtraerValoresXML(RutaArchivoXML, "HTTP" & i)
+                Dim host As String = Valor(Documento, "HTTP" & i)
                 If host <> "" Then HttpColeccion.Add(host)
                 If i = 1 Then Http1 = host
             Next
-            Long.TryParse(ExtraerValoresXML(RutaArchivoXML, "IDCLIENTE"), IDCliente)
-            Long.TryParse(ExtraerValoresXML(RutaArchivoXML, "IDPUNTO"), IDPunto)
-            VersionUpgrade = ExtraerValoresXML(RutaArchivoXML, "NEWVERSION")
-            ShowDialogSync = ExtraerValoresXML(RutaArchivoXML, "SHOWDIALOGSYNC")
+            Long.TryParse(Valor(Documento, "IDCLIENTE"), IDCliente)
+            Long.TryParse(Valor(Documento, "IDPUNTO"), IDPunto)
+            VersionUpgrade = Valor(Documento, "NEWVERSION")
+            ShowDialogSync = Valor(Documento, "SHOWDIALOGSYNC")
         End Sub
 
         ''' <summary>
@@ -34,13 +35,29 @@ Namespace MxStdBioSign
         ''' Nothing for a missing one.
         ''' </summary>
         Public Function ExtraerValoresXML(ByVal RutaArchivoXML As String, ByVal Key As String) As String
+            Return Valor(Cargar(RutaArchivoXML), Key)
+        End Function
+
+        Private Shared Function Cargar(ByVal RutaArchivoXML As String) As XmlDocument
             Dim Documento As New XmlDocument
             Documento.XmlResolver = Nothing
             Documento.Load(RutaArchivoXML)
+            Return Documento
+        End Function
+
+        ''' <summary>
+        ''' The first direct child of the root named Key, or Nothing.
+        ''' </summary>
+        Private Shared Function Elemento(ByVal Documento As XmlDocument, ByVal Key As String) As XmlNode
             For Each Nodo As XmlNode In Documento.DocumentElement.ChildNodes
-                If Nodo.Name = Key Then Return Nodo.InnerText
+                If Nodo.Name = Key Then Return Nodo
             Next
             Return Nothing
+        End Function
+
+        Private Shared Function Valor(ByVal Documento As XmlDocument, ByVal Key As String) As String
+            Dim Nodo As XmlNode = Elemento(Documento, Key)
+            Return If(Nodo Is Nothing, Nothing, Nodo.InnerText)
         End Function
 
         ''' <summary>
@@ -48,13 +65,8 @@ Namespace MxStdBioSign
         ''' written anyway and keeps its attributes.
         ''' </summary>
         Public Sub GrabaValoresXML(ByVal RutaArchivoXML As String, ByVal Key As String, ByVal Valor As String)
-            Dim Documento As New XmlDocument
-            Documento.XmlResolver = Nothing
-            Documento.Load(RutaArchivoXML)
-            Dim Nodo As XmlNode = Nothing
-            For Each Hijo As XmlNode In Documento.DocumentElement.ChildNodes
-                If Hijo.Name = Key Then Nodo = Hijo : Exit For
-            Next
+            Dim Documento As XmlDocument = Cargar(RutaArchivoXML)
+            Dim Nodo As XmlNode = Elemento(Documento, Key)
             If Nodo Is Nothing Then Nodo = Documento.DocumentElement.AppendChild(Documento.CreateElement(Key))
             Nodo.InnerText = Valor
             Dim Atributos As FileAttributes = File.GetAttributes(RutaArchivoXML)

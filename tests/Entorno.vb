@@ -56,13 +56,7 @@ Public Module Entorno
 
     Private Function Consultar(ByVal Cadena As String, ByVal Sql As String, ByVal Valores As Object()) As DataTable
         Using Conexion As New OleDb.OleDbConnection(Cadena)
-            Dim Adaptador As New OleDb.OleDbDataAdapter(Sql, Conexion)
-            For Each Valor As Object In Valores
-                Adaptador.SelectCommand.Parameters.Add("?", Valor)
-            Next
-            Dim Datos As New DataTable
-            Adaptador.Fill(Datos)
-            Return Datos
+            Return MxClienteBioSign.MxMd_BD.Consultar(Conexion, Sql, Valores)
         End Using
     End Function
 
@@ -73,11 +67,7 @@ Public Module Entorno
     Private Sub Ejecutar(ByVal Cadena As String, ByVal Sql As String, ByVal Valores As Object())
         Using Conexion As New OleDb.OleDbConnection(Cadena)
             Conexion.Open()
-            Dim Comando As New OleDb.OleDbCommand(Sql, Conexion)
-            For Each Valor As Object In Valores
-                Comando.Parameters.Add("?", Valor)
-            Next
-            Comando.ExecuteNonQuery()
+            MxClienteBioSign.MxMd_BD.Ejecutar(Conexion, Sql, Valores)
         End Using
     End Sub
 

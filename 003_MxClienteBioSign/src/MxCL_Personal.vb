@@ -57,10 +57,7 @@ Public Class MxCL_Personal
     End Sub
 
     Public Sub New(ByVal IdPersona As Long, ByVal Conexion As OleDbConnection)
-        Dim Datos As New DataTable
-        Dim Consulta As New OleDbDataAdapter("SELECT * FROM MX01_PERSONAL WHERE MX01_ID=?", Conexion)
-        Consulta.SelectCommand.Parameters.Add("@MX01_ID", IdPersona)
-        Consulta.Fill(Datos)
+        Dim Datos As DataTable = MxMd_BD.Consultar(Conexion, "SELECT * FROM MX01_PERSONAL WHERE MX01_ID=?", IdPersona)
         If Datos.Rows.Count > 0 Then Cargar(Datos.Rows(0))
     End Sub
 

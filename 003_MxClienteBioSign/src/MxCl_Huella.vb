@@ -22,10 +22,7 @@ Public Class MxCl_Huella
     ''' Writes the template of the local fingerprint Id.
     ''' </summary>
     Public Sub actualizar_Huella(ByVal Id As Long, ByVal Plantilla As Byte(), ByRef Conexion As OleDbConnection)
-        Dim Comando As New OleDbCommand("UPDATE MX03_HUELLA SET MX03_HUELLA=? WHERE MX03_ID=?", Conexion)
-        Comando.Parameters.Add("@MX03_HUELLA", Plantilla)
-        Comando.Parameters.Add("@MX03_ID", Id)
-        Comando.ExecuteNonQuery()
+        MxMd_BD.Ejecutar(Conexion, "UPDATE MX03_HUELLA SET MX03_HUELLA=? WHERE MX03_ID=?", Plantilla, Id)
     End Sub
 
 End Class

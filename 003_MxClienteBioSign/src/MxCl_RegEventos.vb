@@ -54,8 +54,7 @@ Public Class MxCl_RegEventos
     ''' The person's records of today still open (no exit), newest first.
     ''' </summary>
     Public Function Traer_ultimoReg(ByVal IdPersona As Long) As DataTable
-        Dim Hoy As Date = If(FechaHoraReal() = Nothing, Now, FechaHoraReal()).Date
-        Return MxMd_BD.Consultar(Conexion, "SELECT * FROM MX13_REG_EVENTO WHERE MX01_ID=? AND FECHAELIMINACION IS NULL AND MX13_FH4 IS NULL AND COALESCE(MX13_FH1,MX13_FH2,MX13_FH3) >= ? ORDER BY MX13_ID DESC", IdPersona, Hoy)
+        Return MxMd_BD.Consultar(Conexion, "SELECT * FROM MX13_REG_EVENTO WHERE MX01_ID=? AND FECHAELIMINACION IS NULL AND MX13_FH4 IS NULL AND COALESCE(MX13_FH1,MX13_FH2,MX13_FH3) >= ? ORDER BY MX13_ID DESC", IdPersona, FechaHoraReal().Date)
     End Function
 
     Public Function Traer_RegEventos(ByVal Id As Long) As DataTable

@@ -19,11 +19,10 @@ Public Class MxFr_MarcacionesDiarias
         For Each Columna As String In {"Nombre", "Turno", "Entrada", "Salida Colación", "Entrada Colación", "Salida"}
             Marcas.Columns.Add(Columna)
         Next
-        Dim Hoy As Date = If(FechaHoraReal() = Nothing, Now, FechaHoraReal()).Date
         Using Conexion As New OleDbConnection(strCon)
             For Each Fila As DataRow In MxMd_BD.Consultar(Conexion, "SELECT MX01_PERSONAL.MX01_NOMBRE, MX01_PERSONAL.MX01_APEPAT, MX04_TURNO.MX04_NOMBRE, MX13_FH1, MX13_FH2, MX13_FH3, MX13_FH4 " &
                     "FROM (MX13_REG_EVENTO LEFT JOIN MX01_PERSONAL ON MX13_REG_EVENTO.MX01_ID = MX01_PERSONAL.MX01_ID) LEFT JOIN MX04_TURNO ON MX13_REG_EVENTO.MX04_IDTURNO = MX04_TURNO.MX04_ID " &
-                    "WHERE MX13_REG_EVENTO.FECHAELIMINACION IS NULL AND COALESCE(MX13_FH1,MX13_FH2,MX13_FH3,MX13_FH4) >= ? ORDER BY COALESCE(MX13_FH1,MX13_FH2,MX13_FH3,MX13_FH4)", Hoy).Rows
+                    "WHERE MX13_REG_EVENTO.FECHAELIMINACION IS NULL AND COALESCE(MX13_FH1,MX13_FH2,MX13_FH3,MX13_FH4) >= ? ORDER BY COALESCE(MX13_FH1,MX13_FH2,MX13_FH3,MX13_FH4)", FechaHoraReal().Date).Rows
                 Marcas.Rows.Add(Trim(Fila(0) & " " & Fila(1)), Fila(2), Hora(Fila(3)), Hora(Fila(4)), Hora(Fila(5)), Hora(Fila(6)))
             Next
         End Using

@@ -52,6 +52,14 @@ Public Module Almacen
         Return If(Filas.Rows.Count = 0, Nothing, Filas.Rows(0))
     End Function
 
+    ''' <summary>
+    ''' True when the point's flag Columna of PUNTO is set (1).
+    ''' </summary>
+    Public Function Bandera(ByVal IdPunto As Object, ByVal Columna As String) As Boolean
+        Dim Fila As DataRow = Punto(IdPunto)
+        Return Fila IsNot Nothing AndAlso CLng(Fila(Columna)) = 1
+    End Function
+
     Public Function Empaquetar(ByVal ParamArray Tablas As DataTable()) As Byte()
         Dim Datos As New DataSet
         Datos.Tables.AddRange(Tablas)

@@ -81,8 +81,7 @@ Namespace Servicios
 
     Public Class MxWs_BorraRegistros
         Public Function Lectura_Estado_BorraRegistros(ByVal idPunto As String, ByVal passPunto As String) As String
-            Dim Fila As DataRow = Punto(idPunto)
-            Return CStr(Fila IsNot Nothing AndAlso CLng(Fila("BORRAREGISTROS")) = 1)
+            Return CStr(Bandera(idPunto, "BORRAREGISTROS"))
         End Function
 
         Public Function Escritura_Desactivo_BorraRegistros(ByVal idPunto As String, ByVal passPunto As String) As String
@@ -97,8 +96,7 @@ Namespace Servicios
         End Function
 
         Public Function PuntoSucursalMultiple(ByVal idPunto As String, ByVal pass As String) As Boolean
-            Dim Fila As DataRow = Punto(idPunto)
-            Return Fila IsNot Nothing AndAlso CLng(Fila("SUCURSALMULTIPLE")) = 1
+            Return Bandera(idPunto, "SUCURSALMULTIPLE")
         End Function
 
         ''' <summary>
@@ -161,8 +159,7 @@ Namespace Servicios
         End Function
 
         Private Function Orden(ByVal Columna As String, ByVal idPunto As String) As Boolean
-            Dim Fila As DataRow = Punto(idPunto)
-            If Fila Is Nothing OrElse CLng(Fila(Columna)) <> 1 Then Return False
+            If Not Bandera(idPunto, Columna) Then Return False
             Ejecutar("UPDATE PUNTO SET " & Columna & "=0 WHERE ID=?", CLng(idPunto))
             Return True
         End Function
@@ -175,8 +172,7 @@ Namespace Servicios
 
     Public Class MxWs_LimpiezaBD
         Public Function Flag_BorradoBD(ByVal idCliente As Long, ByVal idPunto As Long) As Boolean
-            Dim Fila As DataRow = Punto(idPunto)
-            Return Fila IsNot Nothing AndAlso CLng(Fila("BORRARBD")) = 1
+            Return Bandera(idPunto, "BORRARBD")
         End Function
 
         Public Function Cambiar_BorradoBD(ByVal idCliente As Long, ByVal idPunto As Long, ByVal flag As Boolean) As Boolean
