@@ -12,4 +12,6 @@ mono "$servidor/Servidor.exe" datos/servidor.db stubs/Servidor/semilla.sql 8443 
 trap 'kill $!' EXIT
 sleep 2
 cd 003_MxClienteBioSign/src/bin/Debug/net48
-mono MxClienteBioSign.exe
+# The runtime, copied under the client's name beside it, gives the process that name and folder.
+cp -u "$(readlink -f "$(command -v mono)")" MxClienteBioSign
+./MxClienteBioSign MxClienteBioSign.exe
