@@ -63,8 +63,13 @@ Public Module Programa
         Dim Bytes As Byte() = Text.Encoding.UTF8.GetBytes("<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""" & Soap & """><soap:Body>" & Respuesta & "</soap:Body></soap:Envelope>")
         Contexto.Response.StatusCode = Estado
         Contexto.Response.ContentType = "text/xml; charset=utf-8"
-        Contexto.Response.OutputStream.Write(Bytes, 0, Bytes.Length)
-        Contexto.Response.Close()
+        Try
+            Contexto.Response.OutputStream.Write(Bytes, 0, Bytes.Length)
+            Contexto.Response.Close()
+        Catch ex As Exception
+            ' The client was closed before it read the answer (Mono wraps the IOException); the
+            ' server goes on.
+        End Try
     End Sub
 
     Private Function Leer(ByVal Elemento As XmlElement, ByVal Tipo As Type) As Object
