@@ -225,7 +225,8 @@ Namespace AxGrFingerXLib
         End Function
 
         ''' <summary>
-        ''' The correlation of the two grids, as 0 to 100.
+        ''' The cube of the correlation of the two grids, as 0 to 100: samples of the same finger
+        ''' score near 100, other fingers (whose correlation reaches about 0.5) stay near 10.
         ''' </summary>
         Private Shared Function Puntaje(ByVal a As Double(), ByVal b As Double()) As Integer
             If a Is Nothing OrElse b Is Nothing Then Return 0
@@ -235,7 +236,7 @@ Namespace AxGrFingerXLib
                 NormaA += a(i) * a(i)
                 NormaB += b(i) * b(i)
             Next
-            Return CInt(Math.Max(0, 100 * Producto / Math.Sqrt(NormaA * NormaB)))
+            Return CInt(Math.Max(0, 100 * (Producto / Math.Sqrt(NormaA * NormaB)) ^ 3))
         End Function
 
     End Class
