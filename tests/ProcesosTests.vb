@@ -80,7 +80,9 @@ Public Class ProcesosTests
         Sembrar("UPDATE PUNTO SET INSTANCIA=999 WHERE ID=?", Id)
         G.NumeroInstancia = 123
         Procesos.Sincronizar()
-        ' Application.Exit closes every open form of the client.
+        ' Application.Exit closes every open form of the client. It also leaves a quit that would
+        ' end the next test's first modal window at once: it is taken here.
+        System.Windows.Forms.Application.DoEvents()
         Assert.True(Procesos.frmActualizador.IsDisposed)
         Assert.Equal(123L, CLng(EnServidor("SELECT INSTANCIA_CERRADA FROM PUNTO WHERE ID=?", Id).Rows(0)(0)))
     End Sub
