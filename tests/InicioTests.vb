@@ -3,7 +3,8 @@ Imports G = MxClienteBioSign.Mx_Def_Generales
 
 ''' <summary>
 ''' The start (Main) up to the licence gate. Main takes its folder from the program's path, so it
-''' runs as the program, from a copy of the build; the registration form is typed in with xdotool.
+''' runs as the program, from a copy of the build, started as the README starts it; the
+''' registration form is typed in with xdotool.
 ''' </summary>
 Public Class InicioTests
     Implements IDisposable
@@ -24,8 +25,16 @@ Public Class InicioTests
         Next
         File.WriteAllText(Path.Combine(App, "Config", "ConfXML.xml"), Configuracion)
         If Respaldo IsNot Nothing Then File.WriteAllText(Path.Combine(App, "CfgBck.mx"), Respaldo)
-        Cliente = Process.Start(New ProcessStartInfo("mono", "MxClienteBioSign.exe") With {.WorkingDirectory = App, .UseShellExecute = False})
+        File.Copy(Process.GetCurrentProcess().MainModule.FileName, Path.Combine(App, "MxClienteBioSign"))
+        Cliente = Arrancar()
     End Sub
+
+    ''' <summary>
+    ''' Through the runtime copied under the program's name beside it, as iniciar.sh runs it.
+    ''' </summary>
+    Private Function Arrancar() As Process
+        Return Process.Start(New ProcessStartInfo(Path.Combine(App, "MxClienteBioSign"), "MxClienteBioSign.exe") With {.WorkingDirectory = App, .UseShellExecute = False})
+    End Function
 
     Private Function Configuracion(ByVal Punto As String, ByVal Cliente As String) As String
         Return "<?xml version=""1.0"" encoding=""utf-8""?><DATASET><HTTP1>localhost:" & Puerto & "</HTTP1><HTTP2>localhost:" & Puerto & "</HTTP2><HTTP3>localhost:" & Puerto & "</HTTP3><HTTP4>localhost:" & Puerto &
@@ -44,8 +53,16 @@ Public Class InicioTests
         Return Salida.Trim()
     End Function
 
+    Private Function EnLicencia() As Boolean
+        Return Esperar(Function() Xdotool("search --name ""Descarga de licencia lector""") <> "", 60)
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Cliente IsNot Nothing AndAlso Not Cliente.HasExited Then Cliente.Kill()
+        For Each Otro As Process In Process.GetProcessesByName("MxClienteBioSign")
+            Otro.Kill()
+        Next
+        ' The next test waits for its own client's message.
+        Esperar(Function() Xdotool("search --name ""Descarga de licencia lector""") = "")
     End Sub
 
     <Fact>
@@ -57,6 +74,45 @@ Public Class InicioTests
         Assert.Contains("Inicio restauracion de archivo de configuracion.", Log())
         Assert.Equal(CStr(Id), New MxStdBioSign.MxCL_ConfXML(Path.Combine(App, "Config", "ConfXML.xml")).ExtraerValoresXML(Path.Combine(App, "Config", "ConfXML.xml"), "IDPUNTO"))
     End Sub
+
+    <Fact>
+    Public Sub SegundaCopia_TerminaYLoRegistra()
+        Dim Id As Integer = NuevoId()
+        Sembrar("INSERT INTO PUNTO (ID, IDCLIENTE, IDSUCURSAL) VALUES (?,?,1)", Id, Id)
+        Iniciar(Configuracion(CStr(Id), CStr(Id)))
+        Assert.True(EnLicencia())
+        Assert.True(Arrancar().WaitForExit(60000))
+        Assert.Contains("Se detecto que la aplicacion se ha intentado iniciar por mas de una vez", Log())
+        Assert.False(Cliente.HasExited)
+    End Sub
+
+    <Fact>
+    Public Sub Reparacion_ReconstruyeLaBaseEnLaCarpetaDelCliente()
+        Dim Id As Integer = NuevoId()
+        Sembrar("INSERT INTO PUNTO (ID, IDCLIENTE, IDSUCURSAL) VALUES (?,?,1)", Id, Id)
+        Iniciar(Configuracion(CStr(Id), CStr(Id)))
+        Assert.True(EnLicencia())
+        Dim Base As String = Path.Combine(App, "BD", "ZendaLor_Cliente.mdb")
+        Jet.Esquema.EjecutarScripts(Base, Path.Combine(App, "BD", "ZendaLor_Cliente.sql"))
+        Using Conexion As New OleDb.OleDbConnection("Data Source=" & Base)
+            Conexion.Open()
+            MxMd_BD.Ejecutar(Conexion, "INSERT INTO MX01_PERSONAL (MX01_ID) VALUES (?)", Id)
+        End Using
+        ' As the forced repair launches it; the new file is whole once the schema's last row is in.
+        Assert.True(G.Lanzar_AppReparadorBD("MxReparador", "MxClienteBioSign", "SILENCIO"))
+        Assert.True(Esperar(Function() Filas(Base, "MX01_PERSONAL") = 0 AndAlso Filas(Base, "MX02_PUNTO") = 1, 30))
+        Assert.Equal(1, Filas(Base & ".REP", "MX01_PERSONAL"))
+    End Sub
+
+    Private Function Filas(ByVal Archivo As String, ByVal Tabla As String) As Integer
+        Try
+            Using Conexion As New OleDb.OleDbConnection("Data Source=" & Archivo)
+                Return MxMd_BD.Consultar(Conexion, "SELECT * FROM " & Tabla).Rows.Count
+            End Using
+        Catch
+            Return -1
+        End Try
+    End Function
 
     <Fact>
     Public Sub SinRespaldoUtil_ElInicioSeDetiene()
