@@ -54,7 +54,7 @@ Public Module Entorno
         Return Consultar(G.strCon, Sql, Valores)
     End Function
 
-    Private Function Consultar(ByVal Cadena As String, ByVal Sql As String, ByVal Valores As Object()) As DataTable
+    Friend Function Consultar(ByVal Cadena As String, ByVal Sql As String, ByVal ParamArray Valores As Object()) As DataTable
         Using Conexion As New OleDb.OleDbConnection(Cadena)
             Return MxClienteBioSign.MxMd_BD.Consultar(Conexion, Sql, Valores)
         End Using
@@ -64,7 +64,7 @@ Public Module Entorno
         Ejecutar(G.strCon, Sql, Valores)
     End Sub
 
-    Private Sub Ejecutar(ByVal Cadena As String, ByVal Sql As String, ByVal Valores As Object())
+    Friend Sub Ejecutar(ByVal Cadena As String, ByVal Sql As String, ByVal ParamArray Valores As Object())
         Using Conexion As New OleDb.OleDbConnection(Cadena)
             Conexion.Open()
             MxClienteBioSign.MxMd_BD.Ejecutar(Conexion, Sql, Valores)

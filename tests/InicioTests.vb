@@ -53,9 +53,12 @@ Public Class InicioTests
         Return Salida.Trim()
     End Function
 
-    Private Function EnLicencia() As Boolean
-        Return Esperar(Function() Xdotool("search --name ""Descarga de licencia lector""") <> "", 60)
-    End Function
+    Private Sub IniciarHastaLaLicencia()
+        Dim Id As Integer = NuevoId()
+        Sembrar("INSERT INTO PUNTO (ID, IDCLIENTE, IDSUCURSAL) VALUES (?,?,1)", Id, Id)
+        Iniciar(Configuracion(CStr(Id), CStr(Id)))
+        Assert.True(Esperar(Function() Xdotool("search --name ""Descarga de licencia lector""") <> "", 60))
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each Otro As Process In Process.GetProcessesByName("MxClienteBioSign")
@@ -77,10 +80,7 @@ Public Class InicioTests
 
     <Fact>
     Public Sub SegundaCopia_TerminaYLoRegistra()
-        Dim Id As Integer = NuevoId()
-        Sembrar("INSERT INTO PUNTO (ID, IDCLIENTE, IDSUCURSAL) VALUES (?,?,1)", Id, Id)
-        Iniciar(Configuracion(CStr(Id), CStr(Id)))
-        Assert.True(EnLicencia())
+        IniciarHastaLaLicencia()
         Assert.True(Arrancar().WaitForExit(60000))
         Assert.Contains("Se detecto que la aplicacion se ha intentado iniciar por mas de una vez", Log())
         Assert.False(Cliente.HasExited)
@@ -88,16 +88,10 @@ Public Class InicioTests
 
     <Fact>
     Public Sub Reparacion_ReconstruyeLaBaseEnLaCarpetaDelCliente()
-        Dim Id As Integer = NuevoId()
-        Sembrar("INSERT INTO PUNTO (ID, IDCLIENTE, IDSUCURSAL) VALUES (?,?,1)", Id, Id)
-        Iniciar(Configuracion(CStr(Id), CStr(Id)))
-        Assert.True(EnLicencia())
+        IniciarHastaLaLicencia()
         Dim Base As String = Path.Combine(App, "BD", "ZendaLor_Cliente.mdb")
         Jet.Esquema.EjecutarScripts(Base, Path.Combine(App, "BD", "ZendaLor_Cliente.sql"))
-        Using Conexion As New OleDb.OleDbConnection("Data Source=" & Base)
-            Conexion.Open()
-            MxMd_BD.Ejecutar(Conexion, "INSERT INTO MX01_PERSONAL (MX01_ID) VALUES (?)", Id)
-        End Using
+        Ejecutar("Data Source=" & Base, "INSERT INTO MX01_PERSONAL (MX01_ID) VALUES (1)")
         ' As the forced repair launches it; the new file is whole once the schema's last row is in.
         Assert.True(G.Lanzar_AppReparadorBD("MxReparador", "MxClienteBioSign", "SILENCIO"))
         Assert.True(Esperar(Function() Filas(Base, "MX01_PERSONAL") = 0 AndAlso Filas(Base, "MX02_PUNTO") = 1, 30))
@@ -106,9 +100,7 @@ Public Class InicioTests
 
     Private Function Filas(ByVal Archivo As String, ByVal Tabla As String) As Integer
         Try
-            Using Conexion As New OleDb.OleDbConnection("Data Source=" & Archivo)
-                Return MxMd_BD.Consultar(Conexion, "SELECT * FROM " & Tabla).Rows.Count
-            End Using
+            Return Consultar("Data Source=" & Archivo, "SELECT * FROM " & Tabla).Rows.Count
         Catch
             Return -1
         End Try
