@@ -57,15 +57,19 @@ Public Class InicioTests
         Dim Id As Integer = NuevoId()
         Sembrar("INSERT INTO PUNTO (ID, IDCLIENTE, IDSUCURSAL) VALUES (?,?,1)", Id, Id)
         Iniciar(Configuracion(CStr(Id), CStr(Id)))
-        Assert.True(Esperar(Function() Xdotool("search --name ""Descarga de licencia lector""") <> "", 60))
+        Assert.True(Esperar(AddressOf EnLicencia, 60))
     End Sub
+
+    Private Function EnLicencia() As Boolean
+        Return Xdotool("search --name ""Descarga de licencia lector""") <> ""
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each Otro As Process In Process.GetProcessesByName("MxClienteBioSign")
             Otro.Kill()
         Next
         ' The next test waits for its own client's message.
-        Esperar(Function() Xdotool("search --name ""Descarga de licencia lector""") = "")
+        Esperar(Function() Not EnLicencia())
     End Sub
 
     <Fact>
