@@ -52,17 +52,22 @@ Public Class SincronizacionTests
             Sembrar("INSERT INTO MX03_HUELLA (MX03_ID, MX01_ID, MX00_IDCLIENTE, MX03_IDDEDO, MX03_HUELLA) VALUES (?,?,?,1,?)", Id + i, Id, Id, New Byte() {CByte(i), 7, 7})
             EjecutarEnPunto("INSERT INTO MX03_HUELLA (MX03_ID, MX01_ID, MX03_IDDEDO, MX03_ACOK) VALUES (?,?,1,?)", Id + i, Id, If(i = 5, 1, 0))
         Next
-        Using Conexion As New OleDb.OleDbConnection(G.strCon)
+        Using Conexion As New OleDb.OleDbConnection(G.strCon), Estado As New FrmStatusHuellas
             Conexion.Open()
             Dim Bajada As New MxCl_SinBajadaHuellas(Conexion, New MxCL_ConfXML(G.FileConf), G.NumPunto, G.PassCliente)
-            Assert.True(Bajada.Gestionar_EnvioIDHuellas(2, "https://localhost:" & Puerto & "/WebService/MxWs_SincroHuellas.asmx"))
+            Assert.True(Bajada.Gestionar_EnvioIDHuellas(2, "https://localhost:" & Puerto & "/WebService/MxWs_SincroHuellas.asmx", Estado))
+            For i As Integer = 1 To 4
+                Dim Fila As DataRow = EnPunto("SELECT MX03_HUELLA, MX03_ACOK FROM MX03_HUELLA WHERE MX03_ID=?", Id + i).Rows(0)
+                Assert.Equal(New Byte() {CByte(i), 7, 7}, CType(Fila(0), Byte()))
+                Assert.Equal(1L, CLng(Fila(1)))
+            Next
+            Assert.True(IsDBNull(EnPunto("SELECT MX03_HUELLA FROM MX03_HUELLA WHERE MX03_ID=?", Id + 5).Rows(0)(0)))
+            ' The same window counts the next pass (the next server) from zero.
+            Sembrar("INSERT INTO MX03_HUELLA (MX03_ID, MX01_ID, MX00_IDCLIENTE, MX03_IDDEDO, MX03_HUELLA) VALUES (?,?,?,1,?)", Id + 6, Id, Id, New Byte() {6, 7, 7})
+            EjecutarEnPunto("INSERT INTO MX03_HUELLA (MX03_ID, MX01_ID, MX03_IDDEDO, MX03_ACOK) VALUES (?,?,1,0)", Id + 6, Id)
+            Assert.True(Bajada.Gestionar_EnvioIDHuellas(2, "https://localhost:" & Puerto & "/WebService/MxWs_SincroHuellas.asmx", Estado))
+            Assert.Equal(1L, CLng(EnPunto("SELECT MX03_ACOK FROM MX03_HUELLA WHERE MX03_ID=?", Id + 6).Rows(0)(0)))
         End Using
-        For i As Integer = 1 To 4
-            Dim Fila As DataRow = EnPunto("SELECT MX03_HUELLA, MX03_ACOK FROM MX03_HUELLA WHERE MX03_ID=?", Id + i).Rows(0)
-            Assert.Equal(New Byte() {CByte(i), 7, 7}, CType(Fila(0), Byte()))
-            Assert.Equal(1L, CLng(Fila(1)))
-        Next
-        Assert.True(IsDBNull(EnPunto("SELECT MX03_HUELLA FROM MX03_HUELLA WHERE MX03_ID=?", Id + 5).Rows(0)(0)))
     End Sub
 
     <Fact>
@@ -73,9 +78,29 @@ Public Class SincronizacionTests
             EjecutarEnPunto("INSERT INTO MX13_REG_EVENTO (MX13_ID, ID_SERVIDOR, MX01_ID, MX13_FH1, FECHAACTUALIZACION) VALUES (?,?,?,?,?)", i, Id + i, Id, Today.AddHours(8), If(i = 1, Now.AddHours(1), Now.AddHours(-1)))
             Sembrar("INSERT INTO MX13_REG_EVENTO (MX13_ID, MX13_IDLOCAL, MX13_IDPUNTO, MX01_ID, MX13_FH1, FECHAACTUALIZACION) VALUES (?,?,?,?,?,?)", Id + i, i, Id, Id, Today.AddHours(9), Now)
         Next
+        ' A column of the point's own, which the server's rows lack.
+        EjecutarEnPunto("ALTER TABLE MX13_REG_EVENTO ADD MX13_NOTA TEXT(20)")
         Bajar()
         Assert.Equal(Today.AddHours(8), CDate(EnPunto("SELECT MX13_FH1 FROM MX13_REG_EVENTO WHERE ID_SERVIDOR=?", Id + 1).Rows(0)(0)))
         Assert.Equal(Today.AddHours(9), CDate(EnPunto("SELECT MX13_FH1 FROM MX13_REG_EVENTO WHERE ID_SERVIDOR=?", Id + 2).Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub Bajada_FilasQueNoSeGuardan_NoAvanzanLaFecha()
+        Dim Id As Integer = NuevoId()
+        NuevoPunto(Id, Id)
+        ' The employee code still numeric, as before the start's schema step.
+        EjecutarEnPunto("ALTER TABLE MX01_PERSONAL ALTER COLUMN MX01_CODEMPLEADO INTEGER")
+        Sembrar("INSERT INTO MX01_PERSONAL (MX01_ID, MX00_IDCLIENTE, MX07_IDSUCURSAL, MX01_RUT, MX01_NOMBRE, MX01_CODEMPLEADO, FECHAACTUALIZACION) VALUES (?,?,1,'1-9','Ana','A-12',?)", Id + 1, Id, Now)
+        Bajar()
+        Assert.True(IsDBNull(EnPunto("SELECT MX02_FHBAJADA FROM MX02_PUNTO").Rows(0)(0)))
+        PasoDeMain("Alter_Columna_CodEmpleado")
+        ' A punch of the point, not uploaded yet, holds the point's id of a punch the server has.
+        EjecutarEnPunto("INSERT INTO MX13_REG_EVENTO (MX13_ID, MX01_ID, MX13_FH1, FECHAACTUALIZACION) VALUES (1,?,?,?)", Id + 1, Today.AddHours(8), Now)
+        Sembrar("INSERT INTO MX13_REG_EVENTO (MX13_IDLOCAL, MX13_IDPUNTO, MX01_ID, MX13_FH1, FECHAACTUALIZACION) VALUES (1,?,?,?,?)", Id, Id + 1, Today.AddHours(9), Now)
+        Bajar()
+        Assert.Equal("A-12", EnPunto("SELECT MX01_CODEMPLEADO FROM MX01_PERSONAL WHERE MX01_ID=?", Id + 1).Rows(0)(0))
+        Assert.True(IsDBNull(EnPunto("SELECT MX02_FHBAJADA FROM MX02_PUNTO").Rows(0)(0)))
     End Sub
 
     <Fact>

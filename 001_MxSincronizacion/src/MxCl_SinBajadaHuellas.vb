@@ -137,6 +137,7 @@ Public Class MxCl_SinBajadaHuellas
 
                     Formulario_Sincronizador.pbarStatus.Maximum = DT_Huellas_Consultar.Rows.Count
                     Formulario_Sincronizador.MaxRange = DT_Huellas_Consultar.Rows.Count
+                    Formulario_Sincronizador.StatRange = 0
                     Formulario_Sincronizador.Refresh()
                     Formulario_Sincronizador.UpdateBar()
 
@@ -159,7 +160,7 @@ Public Class MxCl_SinBajadaHuellas
 
                     If Not IsNothing(Formulario_Sincronizador) Then
 
-                        Formulario_Sincronizador.pbarStatus.Maximum = Cantidad_Huellas
+                        Formulario_Sincronizador.pbarStatus.Maximum = DT_Huellas_Consultar.Rows.Count
                         Formulario_Sincronizador.lblIndicador.Text = "Recepcionando Huellas."
                         Formulario_Sincronizador.Refresh()
 
@@ -192,9 +193,9 @@ Public Class MxCl_SinBajadaHuellas
                         ID_Huellas = ID_Huellas & (FilaID.Item("MX03_ID") & ",")
 
                         ' VB And evaluates both sides. With 500 and 1200 rows, requests go after
-                        ' row 501 (rows 1-501) and after row 1001 (rows 502-1001). Rows 1002-1200
+                        ' row 500 (rows 1-500) and after row 1000 (rows 501-1000). Rows 1001-1200
                         ' are sent after the loop.
-                        If Contador_Huellas_Archivos Mod Cantidad_Huellas = 0 And Contador_Huellas_Archivos > 0 Then
+                        If (Contador_Huellas_Archivos + 1) Mod Cantidad_Huellas = 0 And Contador_Huellas_Archivos > 0 Then
                             IDS_Huellas = Left(ID_Huellas, ID_Huellas.Length - 1)
 
                             objXml.Url = Url_WebServices

@@ -102,10 +102,10 @@ Public Class MxCl_SinEventos
                             'Agregar Registro
                             Dr_Registro = ds_Datos.Tables(0).NewRow
 
-                            ' Every local column is read from the server row, so a server table
-                            ' missing one of them throws, and nothing is saved.
+                            ' Only the local columns that the server table has are read from the
+                            ' server row; the others stay empty.
                             For Each Dato_Columna As DataColumn In ds_Datos.Tables(0).Columns
-                                If ds_Datos.Tables(0).Columns.Contains(Dato_Columna.ColumnName) Then
+                                If Tabla_Envio.Columns.Contains(Dato_Columna.ColumnName) Then
                                     Dr_Registro.Item(Dato_Columna.ColumnName) = DtRow.Item(Dato_Columna.ColumnName)
                                 End If
                             Next
@@ -124,7 +124,7 @@ Public Class MxCl_SinEventos
                                 If FechaLocal <= FechaServer Then
                                     'Remplazamos los datos por los del servidor
                                     For Each Dato_Columna As DataColumn In ds_Datos.Tables(0).Columns
-                                        If ds_Datos.Tables(0).Columns.Contains(Dato_Columna.ColumnName) Then
+                                        If Tabla_Envio.Columns.Contains(Dato_Columna.ColumnName) Then
                                             ' Auto-increment columns keep their local value.
                                             If Not ds_Datos.Tables(0).Columns.Item(Dato_Columna.ColumnName).AutoIncrement Then
                                                 Dr_Registro.Item(Dato_Columna.ColumnName) = DtRow.Item(Dato_Columna.ColumnName)
@@ -144,6 +144,7 @@ Public Class MxCl_SinEventos
             End If
         Catch ExcepTabla As Exception
             'Manejar este error en las aplicaciones
+            Throw
         End Try
     End Sub
 

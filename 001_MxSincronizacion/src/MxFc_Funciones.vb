@@ -23,8 +23,7 @@ Public Module MxFc_Funciones
         Dim strFiltro As String = String.Empty
 
         Try
-            ' A closed connection makes this do nothing; exceptions are caught below and not
-            ' rethrown.
+            ' A closed connection makes this do nothing; exceptions go back to the caller.
             If Conexion_BD.State = ConnectionState.Open Then
                 Dim STR_Consulta As String = "SELECT * FROM " & Nombre_Tabla
                 DAT_Sucursal = New OleDbDataAdapter(STR_Consulta, Conexion_BD)
@@ -44,11 +43,11 @@ Public Module MxFc_Funciones
                             'Agregar Registro
                             Dr_Registro = ds_Datos.Tables(0).NewRow
 
-                            ' Columns come from the local table; a server row lacking one of them
-                            ' throws, which ends the merge before Update.
+                            ' Columns come from the local table; those the server row lacks stay
+                            ' empty.
                             For Each Dato_Columna As DataColumn In ds_Datos.Tables(0).Columns
 
-                                If ds_Datos.Tables(0).Columns.Contains(Dato_Columna.ColumnName) Then
+                                If Tabla_Envio.Columns.Contains(Dato_Columna.ColumnName) Then
                                     Dr_Registro.Item(Dato_Columna.ColumnName) = DtRow.Item(Dato_Columna.ColumnName)
                                 End If
                             Next
@@ -58,7 +57,7 @@ Public Module MxFc_Funciones
                             Dr_Registro = DR_Datos(0)
 
                             For Each Dato_Columna As DataColumn In ds_Datos.Tables(0).Columns
-                                If ds_Datos.Tables(0).Columns.Contains(Dato_Columna.ColumnName) Then
+                                If Tabla_Envio.Columns.Contains(Dato_Columna.ColumnName) Then
                                     If Not ds_Datos.Tables(0).Columns.Item(Dato_Columna.ColumnName).AutoIncrement Then
                                         Dr_Registro.Item(Dato_Columna.ColumnName) = DtRow.Item(Dato_Columna.ColumnName)
                                     End If
@@ -73,6 +72,7 @@ Public Module MxFc_Funciones
             End If
         Catch ExcepTabla As Exception
             'Manejar este error en las aplicaciones
+            Throw
         End Try
 
     End Sub
