@@ -4,7 +4,8 @@ Imports AxGrFingerXLib
 
 ''' <summary>
 ''' The stand-in reader for the tests: finger images made from a seed (the same seed is the same
-''' finger, the sample number adds a little noise) and dropped into the reader's folder.
+''' finger, the sample number adds a little noise; finger 0 is a blank reading) and dropped into
+''' the reader's folder.
 ''' </summary>
 Public Module Lector
 
@@ -21,6 +22,7 @@ Public Module Lector
     End Function
 
     Public Function ImagenHuella(ByVal Dedo As Integer, ByVal Muestra As Integer) As Bitmap
+        If Dedo = 0 Then Return New Bitmap(160, 160)
         Dim Imagen As New Bitmap(160, 200)
         Dim Forma As New Random(Dedo)
         Dim Ruido As New Random(Dedo Xor (Muestra * 65537))
@@ -89,12 +91,14 @@ Public Module Lector
 
     ''' <summary>
     ''' A step that puts the finger on the sensor while the capture dialog is open, once the
-    ''' previous image was consumed.
+    ''' previous image was consumed; a dialog whose capture is complete takes no more.
     ''' </summary>
     Public Function Soltar(ByVal Dedo As Integer, ByVal Muestra As Integer) As Func(Of Boolean)
         Return Function()
                    If Directory.Exists(AxGrFingerXCtrl.CarpetaLector) AndAlso Directory.GetFiles(AxGrFingerXCtrl.CarpetaLector).Length > 0 Then Return False
-                   If Abierta(Of PrilaVia.frmCaptura)() Is Nothing Then Return False
+                   Dim Dialogo As PrilaVia.frmCaptura = Abierta(Of PrilaVia.frmCaptura)()
+                   If Dialogo Is Nothing Then Return False
+                   If Dialogo.CapturaOk Then Return True
                    PonerDedo(Dedo, Muestra)
                    Return True
                End Function

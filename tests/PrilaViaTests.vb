@@ -29,7 +29,7 @@ Public Class CapturaTests
     Public Sub CapturaHuellas_GuardaTresMuestrasDelMismoDedoEnOrden()
         Dim Sensor = NuevoLector()
         Dim Huellas = ConPasos(Function() Captura.CapturaHuellas(3, Sensor),
-                               Soltar(1, 1), Soltar(2, 1), Soltar(1, 2), Soltar(1, 3), Pulsar(Of frmCaptura)(Function(d) d.btnAceptar))
+                               Soltar(1, 1), Soltar(2, 1), Soltar(0, 1), Soltar(1, 2), Soltar(1, 3), Pulsar(Of frmCaptura)(Function(d) d.btnAceptar))
         Assert.NotNull(Huellas)
         Assert.Equal(3, Huellas.Length)
         For i As Integer = 0 To 2

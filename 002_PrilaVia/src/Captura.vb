@@ -11,6 +11,7 @@ Public Module Captura
         FormMuestra.CantidadMuestras = NroHuellas
 
         FormMuestra.ShowDialog(FormOwner)
+        FormMuestra.Dispose()
 
         If FormMuestra.CapturaOk = True Then
             ' The upper bound is NroHuellas - 1. For example, 3 samples give indices 0 to 2.
@@ -37,6 +38,7 @@ Public Module Captura
         FormMuestra.CantidadMuestras = NroHuellas
 
         FormMuestra.ShowDialog()
+        FormMuestra.Dispose()
 
         If FormMuestra.CapturaOk = True Then
             Dim Huellas(NroHuellas - 1) As Definiciones_Generales.HuellaDigital

@@ -183,16 +183,17 @@ Public Class Capturadora
                & "." & vbCrLf & "The license type is '" & licence & "'.", "GrFinger Version")
     End Sub
     Public Function InicializaCaptura() As Integer
-        ' Repeated calls do nothing and return 0 until FinalizaCaptura clears Iniciado.
+        ' Repeated calls after a successful start do nothing and return 0 until FinalizaCaptura
+        ' clears Iniciado.
         If Not Iniciado Then
             template.Size = 0
             raw.img = Nothing
             raw.width = 0
             raw.height = 0
             Dim ret As Integer
-            WriteLog("Se ha inicializado la Captura Correctamente")
             ret = GrFingerX.CapInitialize()
-            Iniciado = True
+            Iniciado = ret >= 0
+            If Iniciado Then WriteLog("Se ha inicializado la Captura Correctamente")
 
             Return ret
         Else
@@ -253,8 +254,10 @@ Public Class Capturadora
         raw.res = e.res
         raw.img = e.rawImage
         WriteLog("Imagen adquirida en el sensor: " & e.idSensor)
-        ' A fresh template keeps data from the previous capture from being reused.
+        ' A fresh template and no images keep data from the previous capture from being reused.
         template = New TTemplate
+        ImagenAdquirida = Nothing
+        ImagenPlantillaAdquirida = Nothing
 
         Dim errorCode As Integer = ExtraerPlantilla()
         ' When extraction fails, CalidadImagen keeps its previous value.

@@ -70,7 +70,7 @@ Friend Class frmCaptura
 
             'Agrego el Template capturado a la lista de los capturados
             HuellasCapturadas.Add(lCantCapturada, oHuella)
-            ' A nonzero nRet marks the reading as accepted, so the prompt below asks for the next
+            ' An nRet of 1 marks the reading as accepted, so the prompt below asks for the next
             ' sample rather than a retry.
             nRet = 1
         Else
@@ -78,7 +78,7 @@ Friend Class frmCaptura
             nRet = oReconocimieto.ComparaTemplates(oHuella.Template, CType(HuellasCapturadas.Item(lCantCapturada), HuellaDigital).Template, nScore)
 
             'Si las huellas son iguales las guardo, sino se descarta la capturada
-            If nRet <> 0 Then
+            If nRet = 1 Then
                 'Si la huella es igual a la capturada la guardo
                 pbPrimera.Image = oHuella.Imagen
                 pbPrimera.Update()
@@ -107,9 +107,9 @@ Friend Class frmCaptura
             oCaptura.FinalizaCaptura()
         Else
             'envío un mensaje que me indica que debo capturar una nueva huella
-            If nRet = 0 Then
-                ' nRet is zero only when the comparison rejected the reading. The sample number
-                ' shown stays the same.
+            If nRet <> 1 Then
+                ' nRet is other than 1 when the comparison rejected the reading or failed. The
+                ' sample number shown stays the same.
                 lblStatusGeneral.Text = "Coloque nuevamente su dedo en el sensor para capturar la muestra número " & CStr(HuellasCapturadas.Count + 1) & " de la huella dactilar, ya que esta última lectura no es valida."
                 lblStatusGeneral.ForeColor = System.Drawing.Color.Red
             Else

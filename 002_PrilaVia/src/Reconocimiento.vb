@@ -167,7 +167,7 @@ Public Class Reconocimiento
     Public Function ComparaTemplates(ByVal Template1 As TTemplate, ByVal Template2 As TTemplate, ByRef score As Integer) As Integer
         Dim retval As Integer
 
-        If TemplateIsValid(Template1) = False And TemplateIsValid(Template2) = False Then
+        If TemplateIsValid(Template1) = False Or TemplateIsValid(Template2) = False Then
             Return ERR_INVALID_TEMPLATE
         End If
 
