@@ -169,6 +169,18 @@ Public Class InicioTests
     End Sub
 
     <Fact>
+    Public Sub GrabaValor_GuardaEnElElementoQueYaExiste()
+        Dim Id As Integer = NuevoId()
+        NuevoPunto(Id, Id)
+        File.WriteAllText(G.FileConf, "<DATASET><IDPUNTO>7</IDPUNTO><SOLOVERIFICA /></DATASET>")
+        G.graba_Valor(G.FileConf, "IDPUNTO")
+        G.graba_Valor(G.FileConf, "SOLOVERIFICA")
+        Dim Documento As New Xml.XmlDocument
+        Documento.Load(G.FileConf)
+        Assert.Equal({"7", "0"}, Documento.DocumentElement.ChildNodes.Cast(Of Xml.XmlNode)().Select(Function(n) n.InnerText).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub Licencia_ElServidorLaRechazaConSuMensaje()
         Dim Id As Integer = NuevoId()
         NuevoPunto(Id, Id)

@@ -47,6 +47,13 @@ Public Class ProcesosTests
     End Sub
 
     <Fact>
+    Public Sub CompactacionFallida_DejaLaBaseComoEstaba()
+        File.WriteAllText(G.FileBD, "dañada")
+        Call New MxCl_CompactaBase().CompactarBase()
+        Assert.Equal("dañada", File.ReadAllText(G.FileBD))
+    End Sub
+
+    <Fact>
     Public Sub BorradoDeRegistros_EliminaLosAntiguosYApagaLaOrden()
         Sembrar("UPDATE PUNTO SET BORRAREGISTROS=1 WHERE ID=?", Id)
         EjecutarEnPunto("INSERT INTO MX10_ASIGNACIONTURNO (MX10_ID, MX10_FH1) VALUES (1,?)", Now.AddDays(-15))
@@ -109,6 +116,55 @@ Public Class ProcesosTests
         Procesos.frmActualizador_Actualizar()
         Assert.True(Esperar(Function() File.ReadAllText(Path.Combine(G.DirLog, "Log.txt")).Contains("Instalador ejecutado"), 30))
         Assert.Contains("MxClienteBioSign " & Version, File.ReadAllText(Path.Combine(G.DirLog, "Log.txt")))
+    End Sub
+
+    Private Function TimerProceso() As System.Timers.Timer
+        Return CType(GetType(MxCl_Procesos).GetProperty("TimerProceso", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Procesos), System.Timers.Timer)
+    End Function
+
+    <Fact>
+    Public Sub ActualizacionQueNoSeDescarga_SeRegistraSinDetenerLosProcesos()
+        ' A published version whose package the server cannot give.
+        Dim Version As String = "99.9." & Id
+        Sembrar("INSERT INTO VERSION (VERSION) VALUES (?)", Version)
+        Try
+            ConPasos(Function() GetType(MxCl_Procesos).GetMethod("Actualizador", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Procesos, Nothing), Responder())
+        Finally
+            Sembrar("DELETE FROM VERSION WHERE VERSION=?", Version)
+        End Try
+        Assert.Contains("Error al descargar la actualizacion", File.ReadAllText(Path.Combine(G.DirLog, "Log.txt")))
+        Assert.True(TimerProceso().Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub ControlDeHora_RelanzamientoFallido_ReanudaLosTimers()
+        Dim Control As Reflection.MethodInfo = GetType(MxCl_Procesos).Assembly.GetType("MxClienteBioSign.Mx_Def_Generales").GetMethod("THoraControl_Elapsed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        G.ValidaFechaHoraReinicio = False
+        G.FlagForzarUp = False
+        Try
+            ' A jump of the clock; RunAppBioSign.exe is not in the point's folder.
+            G.FhMaqAnt = Now.AddMinutes(-10)
+            Control.Invoke(Nothing, {Nothing, Nothing})
+            Assert.True(G.THoraControl.Enabled AndAlso TimerProceso().Enabled)
+            ' A forced repair, with no running client to start MxReparador beside.
+            G.FlagForzarBD = True
+            Control.Invoke(Nothing, {Nothing, Nothing})
+            Assert.True(G.THoraControl.Enabled AndAlso TimerProceso().Enabled)
+        Finally
+            G.THoraControl.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ConciliarMiniHilo_DevuelveALaColaLoQueNoTieneIdServidor()
+        EjecutarEnPunto("INSERT INTO MX13_REG_EVENTO (MX13_ID, ID_SERVIDOR, MX13_FH1) VALUES (1,7,?)", Now)
+        EjecutarEnPunto("INSERT INTO MX13_REG_EVENTO (MX13_ID, MX13_FH1) VALUES (2,?)", Now)
+        Dim Cola As New Queue({1L, 2L})
+        Using Conexion As New OleDb.OleDbConnection(G.strCon)
+            Conexion.Open()
+            Assert.True(Threading.Tasks.Task.Run(Function() Procesos.Conciliar_MiniHilo(Cola, Conexion)).Wait(10000))
+        End Using
+        Assert.Equal({2L}, Cola.ToArray().Cast(Of Long)().ToArray())
     End Sub
 
     <Fact>

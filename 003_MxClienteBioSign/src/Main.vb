@@ -171,8 +171,9 @@ Module Main
             End If
 
             Dim varFileBD_BakPost As New FileInfo(Mx_Def_Generales.FileBD)
-            ' Size in megabytes as a Double; for example, 52,428,800 bytes gives 50.
-            TamañoBD = (varFileBD_BakPost.Length / 1024) / 1024
+            ' Size in megabytes as a Double; for example, 52,428,800 bytes gives 50. A database
+            ' still missing (the repair absent or not done yet) leaves it at 0.
+            If varFileBD_BakPost.Exists Then TamañoBD = (varFileBD_BakPost.Length / 1024) / 1024
 
             Tmp_MxCl_CompactaBase2 = New MxCl_CompactaBase
             EscribirLogAux(DirLog, "-", 1)

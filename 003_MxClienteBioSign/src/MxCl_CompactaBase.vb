@@ -35,7 +35,7 @@ Public Class MxCl_CompactaBase
                 File.Delete(FileTMP)
             End If
 
-            Compacta(Mx_Def_Generales.FileBD, FileTMP, Mx_Def_Generales.PassBD)
+            If Not Compacta(Mx_Def_Generales.FileBD, FileTMP, Mx_Def_Generales.PassBD) Then Throw New IOException("No se pudo compactar " & Mx_Def_Generales.FileBD)
             confXML.EscribirLog(Mx_Def_Generales.DirLog, "Se Compacto la Base de Datos en archivo TEMPORAL(TMP)", 1)
 
             CompaceOk = True

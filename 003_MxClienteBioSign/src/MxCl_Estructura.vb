@@ -180,10 +180,11 @@ Public Class MxCl_Estructura
         Dim TablaBD As New DataTable
 
         'Comando que retorna el tipo de dato que manejan los campos de la tabla MX01_PERSONAL
-        Dim Sql As String = "SELECT DATA_TYPE FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = MX01_PERSONAL AND COLUMN_NAME = MX01_CODEMPLEADO"
+        Dim Sql As String = "SELECT DATA_TYPE FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = ? AND COLUMN_NAME = 'MX01_CODEMPLEADO'"
 
         'Adaptamos el objeto Adaptador al comando
         Adaptador = New OleDb.OleDbDataAdapter(Sql, Con)
+        Adaptador.SelectCommand.Parameters.Add("@TABLE_NAME", Tabla)
         Adaptador.MissingSchemaAction = MissingSchemaAction.AddWithKey
 
         'llenamos la tabla con el contenido del resultado entragado por el comando

@@ -838,6 +838,7 @@ Public Class MxCl_Procesos
             acceso.Fill(Tablaconfiguration)
 
             acceso = Nothing
+            miconec.Close()
 
             If Tablaconfiguration.Rows.Count > 0 Then
 
@@ -1026,7 +1027,8 @@ Public Class MxCl_Procesos
 
         Catch ex As Exception
 
-            MsgBox(ex.Message)
+            ' Logged, not shown: this runs in the periodic processes, which a box would hold.
+            EscribirLogAux(Mx_Def_Generales.DirLog, "Error al descargar la actualizacion: " & ex.Message, 1)
         End Try
     End Sub
 
@@ -1177,12 +1179,13 @@ Public Class MxCl_Procesos
 
         If Cola_MiniHilo.Count > 0 Then
 
-            While (Cola_MiniHilo.Count > 0)
+            ' One pass over the events queued now: those put back wait for the next call.
+            For Pasada As Integer = 1 To Cola_MiniHilo.Count
                 Id_Reg_Evento = Cola_MiniHilo.Dequeue
 
                 If Not existe_IdServidor(Id_Reg_Evento, ConexionBD) Then Cola_MiniHilo.Enqueue(Id_Reg_Evento)
 
-            End While
+            Next
 
             ValRetorno = True
 

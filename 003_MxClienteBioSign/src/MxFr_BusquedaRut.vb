@@ -109,7 +109,7 @@ Public Class MxFr_BusquedaRut
                 MsgBox("RUT invalido", MsgBoxStyle.SystemModal, "BioSign - Autenticacion")
 
                 txtrutCompleto.Focus()
-                txtrutCompleto.Select(0, Rut.Length)
+                txtrutCompleto.Select(0, txtrutCompleto.Text.Length)
                 validar_rut = False
             End If
 

@@ -511,8 +511,8 @@ Partial Public Class MxFr_Display2
 
         If Tipo = False Then
 
-            Call Retorna_MSG("E")
             Call swicth_Paneles(Panel_Activo.Panel_Mensaje)
+            Call Retorna_MSG("E")
 
         Else
 

@@ -187,7 +187,7 @@ Module Mx_Def_Generales
         ' Crea el Objeto Elemento nuevo
         Dim xNEle As System.Xml.XmlElement
         ' The element is created from xmlDoc before Load. Load refills the same document object,
-        ' so the element can still be appended to it.
+        ' so the element can still take the place of the one found.
         xNEle = xmlDoc.CreateElement(kEY)
 
         ' Carga en Memoria Archivo XML de Origen Datos
@@ -200,11 +200,12 @@ Module Mx_Def_Generales
                 ' Si el valor de la variable esta vacio
                 ' Entonces evita que se ingrese un valor null
                 ' Puesto que eso provoca error
+                xNEle.InnerText = xN.InnerText
                 If xNEle.InnerText = "" Then
                     xNEle.InnerText = "0"
                 End If
                 ' Agrega el nuevo Valor encontrado 
-                xmlDoc.DocumentElement.AppendChild(xNEle)
+                xmlDoc.DocumentElement.ReplaceChild(xNEle, xN)
 
                 ' Graba los cambios al archivo XML 
                 xmlDoc.Save(RutaArchivoXML)
@@ -338,6 +339,8 @@ Module Mx_Def_Generales
                     ConfigSW.EscribirLog(DirLog, "------------------------------------------------------", 1)
                     ConfigSW.EscribirLog(DirLog, "Error en la Deteccion Hibernacion ", 1)
                     ConfigSW.EscribirLog(DirLog, "No se reinicio Aplicacion", 1)
+                    THoraControl.Start()
+                    oProcesos.EncenderTimer()
                 End Try
             End If
             ' The baseline moves on even when the relaunch failed, so the same jump is not
@@ -445,8 +448,8 @@ Module Mx_Def_Generales
             Try
                 ' MxReparador.exe is started with the argument SILENCIO from the folder of the
                 ' running MxClienteBioSign process. The 2 s pause then holds this timer thread
-                ' after the launch.
-                Lanzar_AppReparadorBD("MxReparador", "MxClienteBioSign", "SILENCIO")
+                ' after the launch. A launch that fails goes to the Catch, which resumes the timers.
+                If Not Lanzar_AppReparadorBD("MxReparador", "MxClienteBioSign", "SILENCIO") Then Throw New ApplicationException("No se pudo lanzar MxReparador")
                 Threading.Thread.Sleep(2000)
             Catch ex As Exception
                 ConfigSW.EscribirLog(DirLog, "------------------------------------------------------", 1)
@@ -513,14 +516,14 @@ Module Mx_Def_Generales
                               "        IIF(MX13_REG_EVENTO.MX13_FH4 is null,'',MX13_REG_EVENTO.MX13_FH4),       " & _
                               "                                            MX13_REG_EVENTO.MX13_FH3)    ,       " & _
                               "                                            MX13_REG_EVENTO.MX13_FH2)    ,       " & _
-                              "          MX13_REG_EVENTO.MX13_FH1 is null),'DD/MM/YYYY') AS FECHA_MARCACION,    " & _
+                              "          MX13_REG_EVENTO.MX13_FH1),'DD/MM/YYYY') AS FECHA_MARCACION,            " & _
                               " FORMAT(IIF(MX13_REG_EVENTO.MX13_FH4 is null,                                    " & _
                               "        IIF(MX13_REG_EVENTO.MX13_FH3 is null,                                    " & _
                               "        IIF(MX13_REG_EVENTO.MX13_FH2 is null,                                    " & _
                               "        IIF(MX13_REG_EVENTO.MX13_FH1 is null,'',MX13_REG_EVENTO.MX13_FH1),       " & _
                               "                                            MX13_REG_EVENTO.MX13_FH2)    ,       " & _
                               "                                            MX13_REG_EVENTO.MX13_FH3)    ,       " & _
-                              "          MX13_REG_EVENTO.MX13_FH4 is null),'HH:MM') AS HORA_MARCACION,          " & _
+                              "          MX13_REG_EVENTO.MX13_FH4),'HH:MM') AS HORA_MARCACION,                  " & _
                               " FORMAT(MX13_REG_EVENTO.MX13_FH1_TURNO,'HH:MM') AS ENTRADA_TURNO_MARCACION,      " & _
                               " FORMAT(MX13_REG_EVENTO.MX13_FH2_TURNO,'HH:MM') AS SALIDACOL_TURNO_MARCACION,    " & _
                               " FORMAT(MX13_REG_EVENTO.MX13_FH3_TURNO,'HH:MM') AS ENTRADACOL_TURNO_MARCACION,   " & _
@@ -595,7 +598,8 @@ Module Mx_Def_Generales
                               "From MX13_Reg_Evento mx13                                                    " & _
                               "inner join mx01_personal mx01                                                " & _
                               "on mx13.mx01_id=mx01.mx01_id                                                 " & _
-                              "Where IsNull(mx13.mx13_fh1,IsNull(mx13.mx13_fh2,IsNull(mx13.mx13_fh3,               " & _
+                              "Where mx13.fechaeliminacion is null and                                     " & _
+                              "IsNull(mx13.mx13_fh1,IsNull(mx13.mx13_fh2,IsNull(mx13.mx13_fh3,                     " & _
                               "IsNull(mx13.mx13_fh4,mx13.fechaactualizacion)))) >=  ?               "
 
                 ' When all four marks are null, the row is filtered on fechaactualizacion instead.
