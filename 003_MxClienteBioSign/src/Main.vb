@@ -219,6 +219,7 @@ Module Main
                 MxCl_ConfXML_1.EscribirLog(DirLog, "-", 1)
                 MxCl_ConfXML_1.EscribirLog(DirLog, "Error en el borrado de tablas", 1)
                 MxCl_ConfXML_1.EscribirLog(DirLog, "Error :" & ex.Message, 1)
+                cnbase.Close()
             End Try
 
             Tmp_MxCl_CompactaBase2 = Nothing
@@ -241,7 +242,7 @@ Module Main
             ' Fifteen digits from the server time plus the three random digits give an 18-digit
             ' number. That stays under the 19 digits of Long.MaxValue, so the Long.Parse below
             ' does not overflow.
-            strInstancia = FechaServidor.ToString("yyyyMMddhhmmssf") & strRND
+            strInstancia = FechaServidor.ToString("yyyyMMddHHmmssf") & strRND
             Try
                 NumeroInstancia = Long.Parse(strInstancia)
                 MxCl_ConfXML_1.EscribirLogs("Se inicia la aplicacion con la instancia : " & NumeroInstancia, 1)
@@ -885,7 +886,7 @@ Module Main
             ' The restored configuration is left read-only.
             File.SetAttributes(FileConf, FileAttributes.ReadOnly)
             File.SetAttributes(Ruta, FileAttributes.ReadOnly)
-            File.SetAttributes(Ruta, FileAttributes.Hidden)
+            File.SetAttributes(Ruta, FileAttributes.ReadOnly Or FileAttributes.Hidden)
             Restaurar = True
             RestaurarFileConf = Restaurar
         End If

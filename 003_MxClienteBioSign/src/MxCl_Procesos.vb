@@ -77,7 +77,10 @@ Public Class MxCl_Procesos
         Try
             conf = New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
         Catch ex As Exception
-            conf.EscribirLog(Mx_Def_Generales.DirLog, "TRAMPA1", 1)
+            ' Without the configuration no step can run nor log: the cycle waits for the next tick.
+            EscribirLogAux(Mx_Def_Generales.DirLog, "TRAMPA1", 1)
+            TimerProceso.Start()
+            Exit Sub
         End Try
 
 
@@ -500,7 +503,8 @@ Public Class MxCl_Procesos
                     Ejecucion_BioUp(Ejecutable, IO.Path.GetDirectoryName(DirZipSource), "MxClienteBioSign", newVersion)
                 End If
 
-            Catch
+            Catch ex As Exception
+                ConfLocal.EscribirLog(Mx_Def_Generales.DirLog, "Error en la instalacion de la version " & newVersion & ": " & ex.Message, 1)
                 TimerProceso.Start()
             End Try
 
@@ -965,9 +969,9 @@ Public Class MxCl_Procesos
 
             Next Host
         Catch ex As Exception
-            MiConf.EscribirLog(Mx_Def_Generales.DirLog, "------------------------------------------------------", 1)
-            MiConf.EscribirLog(Mx_Def_Generales.DirLog, "Error en las funcion de manejo de Log Remoto.", 1)
-            MiConf.EscribirLog(Mx_Def_Generales.DirLog, "Error: " & ex.Message, 1)
+            EscribirLogAux(Mx_Def_Generales.DirLog, "------------------------------------------------------", 1)
+            EscribirLogAux(Mx_Def_Generales.DirLog, "Error en las funcion de manejo de Log Remoto.", 1)
+            EscribirLogAux(Mx_Def_Generales.DirLog, "Error: " & ex.Message, 1)
         End Try
         objControl = Nothing
         MiConf = Nothing
@@ -1007,9 +1011,9 @@ Public Class MxCl_Procesos
                 Exit For
             Next Host
         Catch ex As Exception
-            MiConf.EscribirLog(Mx_Def_Generales.DirLog, "------------------------------------------------------", 1)
-            MiConf.EscribirLog(Mx_Def_Generales.DirLog, "Error en las funcion de manejo de Borrado de Registros Remoto.", 1)
-            MiConf.EscribirLog(Mx_Def_Generales.DirLog, "Error: " & ex.Message, 1)
+            EscribirLogAux(Mx_Def_Generales.DirLog, "------------------------------------------------------", 1)
+            EscribirLogAux(Mx_Def_Generales.DirLog, "Error en las funcion de manejo de Borrado de Registros Remoto.", 1)
+            EscribirLogAux(Mx_Def_Generales.DirLog, "Error: " & ex.Message, 1)
         End Try
         MiConf = Nothing
 

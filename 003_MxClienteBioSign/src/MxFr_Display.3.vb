@@ -88,25 +88,29 @@ Partial Public Class MxFr_Display
             Conn = New OleDb.OleDbConnection(strCon)
             Conn.Open()
             obx_FrmMarcacion = New MxFr_MarcacionClave()
-            obx_FrmMarcacion.cnx_SQL = Conn
-            obx_FrmMarcacion.ShowDialog()
-            If obx_FrmMarcacion.Id_Persona <> 0 Then
-                FlagMarcaRut = True
-                oCaptura.SensorActivado = False
-                oCaptura.FinalizaCaptura()
-                Muestrate_ModoNormal()
-                ' Records when code mode started; Deshabilita_ModoClave later leaves that mode.
-                FechaHoraActivado = FechaHoraReal()
-                TimerControlClave.Enabled = True
-                TimerControlClave.Start()
+            Try
+                obx_FrmMarcacion.cnx_SQL = Conn
+                obx_FrmMarcacion.ShowDialog()
+                If obx_FrmMarcacion.Id_Persona <> 0 Then
+                    FlagMarcaRut = True
+                    oCaptura.SensorActivado = False
+                    oCaptura.FinalizaCaptura()
+                    Muestrate_ModoNormal()
+                    ' Records when code mode started; Deshabilita_ModoClave later leaves that mode.
+                    FechaHoraActivado = FechaHoraReal()
+                    TimerControlClave.Enabled = True
+                    TimerControlClave.Start()
 
-                ' Bloque_Inicial runs on the same connection the code dialog used, before that
-                ' connection is disposed.
-                Bloque_Inicial(Conn, FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
-            End If
-            Conn.Dispose()
-            Conn = Nothing
-            obx_FrmMarcacion = Nothing
+                    ' Bloque_Inicial runs on the same connection the code dialog used, before that
+                    ' connection is disposed.
+                    Bloque_Inicial(Conn, FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
+                End If
+            Finally
+                Conn.Dispose()
+                Conn = Nothing
+                obx_FrmMarcacion.Dispose()
+                obx_FrmMarcacion = Nothing
+            End Try
         Else
             obx_FrmMarcacion.TopMost = True
         End If

@@ -59,23 +59,27 @@ Partial Public Class MxFr_Display
 
 
             obx_FrmMarcacion = New MxFr_MarcacionClave
-            obx_FrmMarcacion.cnx_SQL = cnx
-            obx_FrmMarcacion.ShowDialog()
+            Try
+                obx_FrmMarcacion.cnx_SQL = cnx
+                obx_FrmMarcacion.ShowDialog()
 
-            If obx_FrmMarcacion.Id_Persona <> 0 Then ' Se Desconecto el Lector y Marco correctamente
-                FlagMarcaRut = True
-                oCaptura.SensorActivado = False
-                oCaptura.FinalizaCaptura()
-                Muestrate_ModoNormal()
-                FechaHoraActivado = FechaHoraReal()
-                TimerControlClave.Enabled = True ' Con este método controlamos si estuvo activo sin realizar Marcas.
-                TimerControlClave.Start()
-                Bloque_Inicial(cnx, FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
-            End If
+                If obx_FrmMarcacion.Id_Persona <> 0 Then ' Se Desconecto el Lector y Marco correctamente
+                    FlagMarcaRut = True
+                    oCaptura.SensorActivado = False
+                    oCaptura.FinalizaCaptura()
+                    Muestrate_ModoNormal()
+                    FechaHoraActivado = FechaHoraReal()
+                    TimerControlClave.Enabled = True ' Con este método controlamos si estuvo activo sin realizar Marcas.
+                    TimerControlClave.Start()
+                    Bloque_Inicial(cnx, FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
+                End If
+            Finally
 
-            cnx.Dispose()
-            cnx = Nothing
-            obx_FrmMarcacion = Nothing
+                cnx.Dispose()
+                cnx = Nothing
+                obx_FrmMarcacion.Dispose()
+                obx_FrmMarcacion = Nothing
+            End Try
         Else ' Ya Fue llamado
             obx_FrmMarcacion.TopMost = True 'Para hacerlo el FOCUS
         End If

@@ -314,27 +314,31 @@ Partial Public Class MxFr_Display2
                 cnbase = New OleDb.OleDbConnection(strCon)
             cnbase.Open()
             obx_FrmMarcacion = New MxFr_MarcacionClave
-            obx_FrmMarcacion.cnx_SQL = cnbase
-                obx_FrmMarcacion.ShowDialog()
-            If obx_FrmMarcacion.Id_Persona <> 0 Then
-                FlagMarcaRut = True
+            Try
+                obx_FrmMarcacion.cnx_SQL = cnbase
+                    obx_FrmMarcacion.ShowDialog()
+                If obx_FrmMarcacion.Id_Persona <> 0 Then
+                    FlagMarcaRut = True
 
-                ' The sensor is switched off before the code punch is processed.
-                oCaptura.SensorActivado = False
-                oCaptura.FinalizaCaptura()
+                    ' The sensor is switched off before the code punch is processed.
+                    oCaptura.SensorActivado = False
+                    oCaptura.FinalizaCaptura()
 
-                    Muestrate_ModoNormal()
-                FechaHoraActivado = FechaHoraReal()
+                        Muestrate_ModoNormal()
+                    FechaHoraActivado = FechaHoraReal()
 
-                TimerControlClave.Enabled = True
-                TimerControlClave.Start()
+                    TimerControlClave.Enabled = True
+                    TimerControlClave.Start()
 
-                Bloque_Inicial(cnbase, FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
+                    Bloque_Inicial(cnbase, FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
 
-            End If
-            cnbase.Dispose()
-            cnbase = Nothing
-            obx_FrmMarcacion = Nothing
+                End If
+            Finally
+                cnbase.Dispose()
+                cnbase = Nothing
+                obx_FrmMarcacion.Dispose()
+                obx_FrmMarcacion = Nothing
+            End Try
         Else
             obx_FrmMarcacion.TopMost = True
         End If
@@ -700,6 +704,7 @@ Partial Public Class MxFr_Display2
         VariableAux = ""
         ValorAux = ""
         e.HasMorePages = False
+        printFont.Dispose()
     End Sub
 
     ''' <summary>

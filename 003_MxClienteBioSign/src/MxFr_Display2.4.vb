@@ -66,26 +66,30 @@ Partial Public Class MxFr_Display2
             Dim CnxSQL As New OleDbConnection(strCon)
             CnxSQL.Open()
             obx_FrmMarcacion = New MxFr_MarcacionClave
-            obx_FrmMarcacion.cnx_SQL = CnxSQL
-            obx_FrmMarcacion.ShowDialog()
-            ' Id_Persona 0 means no person was identified, so key mode is not opened.
-            If obx_FrmMarcacion.Id_Persona <> 0 Then
-                FlagMarcaRut = True
-                ' Fingerprint capture stays stopped while the typed-ID window is open.
-                oCaptura.SensorActivado = False
-                oCaptura.FinalizaCaptura()
-                Muestrate_ModoNormal()
-                ' Set before the timer starts so the first Elapsed measures from this moment.
-                FechaHoraActivado = FechaHoraReal()
-                TimerControlClave.Enabled = True
-                TimerControlClave.Start()
-                Bloque_Inicial(CnxSQL, FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
-            End If
-            ' Runs only after Bloque_Inicial has used the open connection.
-            CnxSQL.Dispose()
-            CnxSQL = Nothing
-            ' Cleared so the next click creates a fresh dialog.
-            obx_FrmMarcacion = Nothing
+            Try
+                obx_FrmMarcacion.cnx_SQL = CnxSQL
+                obx_FrmMarcacion.ShowDialog()
+                ' Id_Persona 0 means no person was identified, so key mode is not opened.
+                If obx_FrmMarcacion.Id_Persona <> 0 Then
+                    FlagMarcaRut = True
+                    ' Fingerprint capture stays stopped while the typed-ID window is open.
+                    oCaptura.SensorActivado = False
+                    oCaptura.FinalizaCaptura()
+                    Muestrate_ModoNormal()
+                    ' Set before the timer starts so the first Elapsed measures from this moment.
+                    FechaHoraActivado = FechaHoraReal()
+                    TimerControlClave.Enabled = True
+                    TimerControlClave.Start()
+                    Bloque_Inicial(CnxSQL, FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
+                End If
+            Finally
+                ' Runs only after Bloque_Inicial has used the open connection.
+                CnxSQL.Dispose()
+                CnxSQL = Nothing
+                ' Cleared so the next click creates a fresh dialog.
+                obx_FrmMarcacion.Dispose()
+                obx_FrmMarcacion = Nothing
+            End Try
         Else
             obx_FrmMarcacion.TopMost = True
         End If

@@ -107,9 +107,9 @@ Partial Public Class MxFr_Display3
                         ' lunch out or entry can still be recorded.
                         If IsDBNull(objFila("mx13_fh2")) Then
                             Colbotones.Add("SC")
-                            If IsDBNull(objFila("mx13_fh1")) Then
-                                Colbotones.Add("E")
-                            End If
+                        End If
+                        If IsDBNull(objFila("mx13_fh1")) Then
+                            Colbotones.Add("E")
                         End If
                     Case "MX13_FH3"
                         Colbotones.Add("S")

@@ -106,7 +106,7 @@ Partial Public Class MxFr_Display3
         'Fin de proceso  
         TiempofinRecon = Now
         tiempopartcial = TiempofinRecon.Subtract(TiempoiniRecon)
-        milli = tiempopartcial.Milliseconds
+        milli = tiempopartcial.TotalMilliseconds
         tiempoTotal += milli
         ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Tiempo Reconocimiento: " & tiempoTotal & "ms , en un Universo de: " & Mx_Def_Generales.Huellas.Rows.Count & " huellas", 1)
 
@@ -213,7 +213,7 @@ Partial Public Class MxFr_Display3
         'Fin de proceso  
         TiempofinRecon = Now
         tiempopartcial = TiempofinRecon.Subtract(TiempoiniRecon)
-        milli = tiempopartcial.Milliseconds
+        milli = tiempopartcial.TotalMilliseconds
         tiempoTotal += milli
         ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Tiempo Reconocimiento: " & tiempoTotal & "ms , en un Universo de: " & contHuellas & " huellas", 1)
 
@@ -417,28 +417,32 @@ Partial Public Class MxFr_Display3
             cn_BioSign = New OleDbConnection(Mx_Def_Generales.strCon)
             cn_BioSign.Open()
             obx_FrmMarcacion = New MxFr_MarcacionClave
-            obx_FrmMarcacion.cnx_SQL = cn_BioSign
-            obx_FrmMarcacion.ShowDialog()
-            If obx_FrmMarcacion.Id_Persona <> 0 Then
-                Mx_Def_Generales.FlagMarcaRut = True
-                ' The fingerprint sensor is switched off and capture ended before the code punch
-                ' is processed, so a finger read cannot interleave with it.
-                oCaptura.SensorActivado = False
-                oCaptura.FinalizaCaptura()
+            Try
+                obx_FrmMarcacion.cnx_SQL = cn_BioSign
+                obx_FrmMarcacion.ShowDialog()
+                If obx_FrmMarcacion.Id_Persona <> 0 Then
+                    Mx_Def_Generales.FlagMarcaRut = True
+                    ' The fingerprint sensor is switched off and capture ended before the code punch
+                    ' is processed, so a finger read cannot interleave with it.
+                    oCaptura.SensorActivado = False
+                    oCaptura.FinalizaCaptura()
 
-                Muestrate_ModoNormal()
-                FechaHoraActivado = Mx_Def_Generales.FechaHoraReal()
+                    Muestrate_ModoNormal()
+                    FechaHoraActivado = Mx_Def_Generales.FechaHoraReal()
 
-                ' TimerControlClave is started at the same moment FechaHoraActivado is taken.
-                TimerControlClave.Enabled = True
-                TimerControlClave.Start()
-                Bloque_Inicial(cn_BioSign, Mx_Def_Generales.FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
+                    ' TimerControlClave is started at the same moment FechaHoraActivado is taken.
+                    TimerControlClave.Enabled = True
+                    TimerControlClave.Start()
+                    Bloque_Inicial(cn_BioSign, Mx_Def_Generales.FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
 
-            End If
-            cn_BioSign.Dispose()
-            cn_BioSign = Nothing
-            ' Cleared so the next menu click creates a fresh dialog.
-            obx_FrmMarcacion = Nothing
+                End If
+            Finally
+                cn_BioSign.Dispose()
+                cn_BioSign = Nothing
+                ' Cleared so the next menu click creates a fresh dialog.
+                obx_FrmMarcacion.Dispose()
+                obx_FrmMarcacion = Nothing
+            End Try
         Else
             obx_FrmMarcacion.TopMost = True
         End If

@@ -275,6 +275,7 @@ Partial Public Class MxFr_Display3
         VariableAux = ""
         ValorAux = ""
         e.HasMorePages = False
+        CurrentFont.Dispose()
 
     End Sub
 
@@ -428,37 +429,40 @@ Partial Public Class MxFr_Display3
             xCnx_Sql.Open()
 
             obx_FrmMarcacion = New MxFr_MarcacionClave
-            obx_FrmMarcacion.cnx_SQL = xCnx_Sql
-            obx_FrmMarcacion.ShowDialog()
+            Try
+                obx_FrmMarcacion.cnx_SQL = xCnx_Sql
+                obx_FrmMarcacion.ShowDialog()
 
-            ' Id_Persona 0 means the dialog returned without an identified person, so no punch is
-            ' recorded.
-            If obx_FrmMarcacion.Id_Persona <> 0 Then
+                ' Id_Persona 0 means the dialog returned without an identified person, so no
+                ' punch is recorded.
+                If obx_FrmMarcacion.Id_Persona <> 0 Then
 
-                FlagMarcaRut = True
+                    FlagMarcaRut = True
 
-                ' The sensor is switched off so that a fingerprint cannot be captured while a key
-                ' punch is being processed.
-                oCaptura.SensorActivado = False
-                oCaptura.FinalizaCaptura()
+                    ' The sensor is switched off so that a fingerprint cannot be captured while a
+                    ' key punch is being processed.
+                    oCaptura.SensorActivado = False
+                    oCaptura.FinalizaCaptura()
 
-                Muestrate_ModoNormal()
+                    Muestrate_ModoNormal()
 
-                ' The activation time is stored before the key-mode timer starts.
-                FechaHoraActivado = FechaHoraReal()
+                    ' The activation time is stored before the key-mode timer starts.
+                    FechaHoraActivado = FechaHoraReal()
 
-                'Activa la Verificación del ModoClave:
-                TimerControlClave.Enabled = True
-                TimerControlClave.Start()
+                    'Activa la Verificación del ModoClave:
+                    TimerControlClave.Enabled = True
+                    TimerControlClave.Start()
 
-                Bloque_Inicial(xCnx_Sql, FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
-            End If
-
-            ' The connection is released only after Bloque_Inicial has used it. If Open throws,
-            ' the exception leaves the handler and no dialog is created.
-            xCnx_Sql.Dispose()
-            xCnx_Sql = Nothing
-            obx_FrmMarcacion = Nothing
+                    Bloque_Inicial(xCnx_Sql, FlagMarcaRut, obx_FrmMarcacion.Id_Persona)
+                End If
+            Finally
+                ' The connection is released only after Bloque_Inicial has used it. If Open throws,
+                ' the exception leaves the handler and no dialog is created.
+                xCnx_Sql.Dispose()
+                xCnx_Sql = Nothing
+                obx_FrmMarcacion.Dispose()
+                obx_FrmMarcacion = Nothing
+            End Try
 
         Else
 

@@ -104,7 +104,7 @@ Public Class MxFr_Enrolamiento
                             IDHuella = 0
                         End Try
                         If IDHuella <> 0 Then Exit For
-                        IntentosFallidos = 1
+                        If i = 4 Then IntentosFallidos = 1
                     Next
                 End If
             Else 'ACTUALIZACION DE ESTADOS
@@ -121,12 +121,12 @@ Public Class MxFr_Enrolamiento
                             IDHuella = 0
                         End Try
                         If IDHuella <> 0 Then Exit For
-                        IntentosFallidos = 1
+                        If i = 4 Then IntentosFallidos = 1
                     Next
                 End If
             End If
         Next
-        ' Each failed server attempt sets the flag. While it is set the form stays open with the
+        ' A print that no server took sets the flag. While it is set the form stays open with the
         ' pending entries, so Grabar can be pressed again.
         If IntentosFallidos = 1 Then MsgBox("NO SE HA PODIDO ESTABLECER CONEXION CON EL SERVIDOR CENTRAL, SI DESEA INTERTAR NUEVAMENTE PRESIONE 'GRABAR', SINO CANCELE", MsgBoxStyle.Information, "ADVERTENCIA")
         SincronizacionWS = Nothing
