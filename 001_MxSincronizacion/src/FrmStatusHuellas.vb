@@ -12,7 +12,6 @@ Public Class FrmStatusHuellas
 
     Public Event Sincronizar()
 
-    Private HSincro1 As Int32
     Public MaxRange As Long = 0
     Public StatRange As Long = 0
 
@@ -27,7 +26,6 @@ Public Class FrmStatusHuellas
     End Sub
 
     Sub Muestrate()
-        Dim ua As Long
         Me.Opacity = 1
         Me.Visible = True
         Me.Activate()

@@ -23,8 +23,6 @@ Public Class MxCl_SinBajadaHuellas
 
     Private urlBaseZendaLor As String = ""
 
-    Private WithEvents TimerSincro As New System.Timers.Timer(1000.0)
-
     Private obx_Sincronizador As FrmStatusHuellas
 
     ''' <summary>
@@ -79,13 +77,13 @@ Public Class MxCl_SinBajadaHuellas
         obx_Sincronizador.Show()
         obx_Sincronizador.Apagate()
 
-        Dim i_Coleccion As String
+        Dim alias_nodo As String
 
-        For Each i_Coleccion In ConfXML.HttpColeccion
+        For Each alias_nodo In ConfXML.HttpColeccion
 
             ' Each URL is the protocol prefix, then the server entry, then
             ' "/WebService/MxWs_SincroHuellas.asmx".
-            urlBaseZendaLor = protocolWsZendaLor + i_Coleccion + urlWsZendaLor
+            urlBaseZendaLor = protocolWsZendaLor + alias_nodo + urlWsZendaLor
 
             ' Each retry queries the pending rows again, so batches saved on an earlier server are
             ' not requested again.
@@ -119,7 +117,7 @@ Public Class MxCl_SinBajadaHuellas
 
         Dim DSHuellas_Sincro As DataSet
 
-        Dim objXml As MxWs_SincroHuellas.MxWs_SincroHuellas
+        Dim objWebS As MxWs_SincroHuellas.MxWs_SincroHuellas
 
         Dim IDS_Huellas As String = String.Empty
 
@@ -127,7 +125,7 @@ Public Class MxCl_SinBajadaHuellas
 
         Try
 
-            objXml = New MxWs_SincroHuellas.MxWs_SincroHuellas
+            objWebS = New MxWs_SincroHuellas.MxWs_SincroHuellas
 
             DT_Huellas_Consultar = Consultar_HuellasActualiza(Estados_Huellas.NoActualizado)
 
@@ -156,7 +154,7 @@ Public Class MxCl_SinBajadaHuellas
 
                     IDS_Huellas = Left(ID_Huellas, ID_Huellas.Length - 1)
 
-                    objXml.Url = Url_WebServices
+                    objWebS.Url = Url_WebServices
 
                     If Not IsNothing(Formulario_Sincronizador) Then
 
@@ -167,7 +165,7 @@ Public Class MxCl_SinBajadaHuellas
                     End If
 
                     ' The service returns compressed data, which is decompressed into a DataSet.
-                    DSHuellas_Sincro = MxCL_Compresion.DecompressDataSet(objXml.Sincro_Huellas(IDS_Huellas, CStr(Id_Punto), Pass_Punto))
+                    DSHuellas_Sincro = MxCL_Compresion.DecompressDataSet(objWebS.Sincro_Huellas(IDS_Huellas, CStr(Id_Punto), Pass_Punto))
 
                     If Not IsNothing(Formulario_Sincronizador) Then
 
@@ -198,7 +196,7 @@ Public Class MxCl_SinBajadaHuellas
                         If (Contador_Huellas_Archivos + 1) Mod Cantidad_Huellas = 0 And Contador_Huellas_Archivos > 0 Then
                             IDS_Huellas = Left(ID_Huellas, ID_Huellas.Length - 1)
 
-                            objXml.Url = Url_WebServices
+                            objWebS.Url = Url_WebServices
 
                             If Not IsNothing(Formulario_Sincronizador) Then
 
@@ -208,7 +206,7 @@ Public Class MxCl_SinBajadaHuellas
 
                             End If
 
-                            DSHuellas_Sincro = MxCL_Compresion.DecompressDataSet(objXml.Sincro_Huellas(IDS_Huellas, CStr(Id_Punto), Pass_Punto))
+                            DSHuellas_Sincro = MxCL_Compresion.DecompressDataSet(objWebS.Sincro_Huellas(IDS_Huellas, CStr(Id_Punto), Pass_Punto))
 
                             If Not IsNothing(Formulario_Sincronizador) Then
 
@@ -236,7 +234,7 @@ Public Class MxCl_SinBajadaHuellas
 
                         IDS_Huellas = Left(ID_Huellas, ID_Huellas.Length - 1)
 
-                        DSHuellas_Sincro = MxCL_Compresion.DecompressDataSet(objXml.Sincro_Huellas(IDS_Huellas, CStr(Id_Punto), Pass_Punto))
+                        DSHuellas_Sincro = MxCL_Compresion.DecompressDataSet(objWebS.Sincro_Huellas(IDS_Huellas, CStr(Id_Punto), Pass_Punto))
 
                         Actualizar_Huellas(DSHuellas_Sincro, IDS_Huellas, Formulario_Sincronizador)
 
@@ -269,14 +267,14 @@ Public Class MxCl_SinBajadaHuellas
     ''' Local IDs missing from the download stay at 0 and are requested again next run. IDHuellas
     ''' must not be empty, because CLng("") throws.
     ''' </summary>
-    Public Overloads Sub Actualizar_Huellas(ByRef DSHuellasSincro As DataSet, _
+    Public Sub Actualizar_Huellas(ByRef DSHuellasSincro As DataSet, _
                                             ByVal IDHuellas As String, _
                                             Optional ByRef Formulario_Sincronizador As FrmStatusHuellas = Nothing)
 
         Dim DSHuellas As DataSet = New DataSet
         Dim DA_Huellas As OleDb.OleDbDataAdapter
         Dim DR_HuellasUpdate As DataRow()
-        Dim CMD_Update As OleDb.OleDbCommandBuilder
+        Dim CMD_Builder As OleDb.OleDbCommandBuilder
 
         ' For example, "12,15,40" gives three IDs and the placeholders "?,?,?".
         Dim Lista_IDs As String() = IDHuellas.Split(","c)
@@ -303,7 +301,7 @@ Public Class MxCl_SinBajadaHuellas
         ' Loads the primary key, which the command builder needs to generate the UPDATE statement.
         DA_Huellas.MissingSchemaAction = Data.MissingSchemaAction.AddWithKey
         DA_Huellas.Fill(DSHuellas, "MX03_HUELLA")
-        CMD_Update = New OleDb.OleDbCommandBuilder(DA_Huellas)
+        CMD_Builder = New OleDb.OleDbCommandBuilder(DA_Huellas)
 
         For Each row_HuellasSincro As DataRow In DSHuellasSincro.Tables(0).Rows
 

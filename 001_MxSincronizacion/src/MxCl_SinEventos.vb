@@ -72,10 +72,9 @@ Public Class MxCl_SinEventos
                         ByVal Campo_ClaveExterno As String, _
                         ByRef Conexion_BD As OleDb.OleDbConnection)
         Dim ds_Datos As New DataSet
-        Dim DAT_Sucursal As OleDbDataAdapter
+        Dim DA_Tabla As OleDbDataAdapter
         Dim CMD_Builder As OleDbCommandBuilder
         Dim DR_Datos() As DataRow
-        Dim Col_campos() As DataColumn
         Dim Dr_Registro As DataRow
         Dim strFiltro As String = String.Empty
         Dim FechaLocal As Object = Nothing
@@ -84,12 +83,12 @@ Public Class MxCl_SinEventos
         Try
             If Conexion_BD.State = ConnectionState.Open Then
                 Dim STR_Consulta As String = "SELECT * FROM " & Nombre_Tabla
-                DAT_Sucursal = New OleDbDataAdapter(STR_Consulta, Conexion_BD)
+                DA_Tabla = New OleDbDataAdapter(STR_Consulta, Conexion_BD)
                 ' AddWithKey loads the primary key, which the command builder needs to generate
                 ' update commands.
-                DAT_Sucursal.MissingSchemaAction = MissingSchemaAction.AddWithKey
-                DAT_Sucursal.Fill(ds_Datos, Nombre_Tabla)
-                CMD_Builder = New OleDbCommandBuilder(DAT_Sucursal)
+                DA_Tabla.MissingSchemaAction = MissingSchemaAction.AddWithKey
+                DA_Tabla.Fill(ds_Datos, Nombre_Tabla)
+                CMD_Builder = New OleDbCommandBuilder(DA_Tabla)
 
                 If Tabla_Envio.Rows.Count > 0 Then
                     For Each DtRow As DataRow In Tabla_Envio.Rows
@@ -136,7 +135,7 @@ Public Class MxCl_SinEventos
                         End If
                     Next
                     'Actualizar Tabla
-                    DAT_Sucursal.Update(ds_Datos, Nombre_Tabla)
+                    DA_Tabla.Update(ds_Datos, Nombre_Tabla)
                     ' All changes are written in one Update after the loop; an empty server table
                     ' writes nothing.
                     DR_Datos = Nothing

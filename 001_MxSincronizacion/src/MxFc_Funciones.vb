@@ -15,10 +15,9 @@ Public Module MxFc_Funciones
                      ByRef Conexion_BD As OleDb.OleDbConnection)
 
         Dim ds_Datos As New DataSet
-        Dim DAT_Sucursal As OleDbDataAdapter
+        Dim DA_Tabla As OleDbDataAdapter
         Dim CMD_Builder As OleDbCommandBuilder
         Dim DR_Datos() As DataRow
-        Dim Col_campos() As DataColumn
         Dim Dr_Registro As DataRow
         Dim strFiltro As String = String.Empty
 
@@ -26,11 +25,11 @@ Public Module MxFc_Funciones
             ' A closed connection makes this do nothing; exceptions go back to the caller.
             If Conexion_BD.State = ConnectionState.Open Then
                 Dim STR_Consulta As String = "SELECT * FROM " & Nombre_Tabla
-                DAT_Sucursal = New OleDbDataAdapter(STR_Consulta, Conexion_BD)
-                DAT_Sucursal.MissingSchemaAction = MissingSchemaAction.AddWithKey
+                DA_Tabla = New OleDbDataAdapter(STR_Consulta, Conexion_BD)
+                DA_Tabla.MissingSchemaAction = MissingSchemaAction.AddWithKey
 
-                DAT_Sucursal.Fill(ds_Datos, Nombre_Tabla)
-                CMD_Builder = New OleDbCommandBuilder(DAT_Sucursal)
+                DA_Tabla.Fill(ds_Datos, Nombre_Tabla)
+                CMD_Builder = New OleDbCommandBuilder(DA_Tabla)
 
                 If Tabla_Envio.Rows.Count > 0 Then
                     For Each DtRow As DataRow In Tabla_Envio.Rows
@@ -66,7 +65,7 @@ Public Module MxFc_Funciones
                         End If
                     Next
                     'Actualizar Tabla
-                    DAT_Sucursal.Update(ds_Datos, Nombre_Tabla)
+                    DA_Tabla.Update(ds_Datos, Nombre_Tabla)
                     DR_Datos = Nothing
                 End If
             End If

@@ -16,7 +16,6 @@ Public Class frmStatus
     ''' Ten-second timer; it runs only while the window is shown.
     ''' </summary>
     Private TimerHora As New System.Timers.Timer(10000)
-    Private HSincro1 As Int32
     Public MaxRange As Long = 0
     Public StatRange As Long = 0
 
@@ -37,7 +36,6 @@ Public Class frmStatus
     End Sub
 
     Private Sub Muestrate()
-        Dim ua As Long
         Me.Opacity = 1
         Me.Visible = True
         Me.TimerHora.Enabled = True
