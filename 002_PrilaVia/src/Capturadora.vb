@@ -97,7 +97,7 @@ Public Class Capturadora
 
     End Sub
 
-#Region "EventosNugget"
+#Region "Eventos"
     Public Event DedoAbajo()
     Public Event Lectura()
     Public Event ActividadLog(ByVal Mensaje As String)
@@ -134,20 +134,20 @@ Public Class Capturadora
     ''' </summary>
     Private Sub CopiarImagenes(ByVal context As Integer)
         Dim HPal As stdole.IPictureDisp = Nothing
-        Dim p As Integer
+        Dim hdc As Integer
         ' The screen DC is released below once both images are built.
-        p = GetDC(0)
-        GrFingerX.BiometricDisplay(template.tpt, raw.img, CInt(raw.width), CInt(raw.height), CInt(raw.res), p, HPal, context)
+        hdc = GetDC(0)
+        GrFingerX.BiometricDisplay(template.tpt, raw.img, CInt(raw.width), CInt(raw.height), CInt(raw.res), hdc, HPal, context)
         If HPal IsNot Nothing Then
             ImagenPlantillaAdquirida = Image.FromHbitmap(New IntPtr(HPal.Handle), New IntPtr(HPal.hPal))
         End If
 
-        GrFingerX.CapRawImageToHandle(raw.img, CInt(raw.width), CInt(raw.height), p, HPal)
+        GrFingerX.CapRawImageToHandle(raw.img, CInt(raw.width), CInt(raw.height), hdc, HPal)
         If HPal IsNot Nothing Then
             Resolucion = raw.res
             ImagenAdquirida = Image.FromHbitmap(New IntPtr(HPal.Handle), New IntPtr(HPal.hPal))
         End If
-        ReleaseDC(0, p)
+        ReleaseDC(0, hdc)
     End Sub
     ''' <summary>
     ''' Returns the Extract result: 0, 1 or 2 for low, medium or high quality, or a negative error

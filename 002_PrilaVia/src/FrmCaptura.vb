@@ -9,7 +9,7 @@ Imports System.ComponentModel
 Friend Class frmCaptura
     Inherits System.Windows.Forms.Form
     Private WithEvents oCaptura As Capturadora
-    Private WithEvents oReconocimieto As Reconocimiento
+    Private WithEvents oReconocimiento As Reconocimiento
 
     Public Sub New()
         MyBase.New()
@@ -31,7 +31,7 @@ Friend Class frmCaptura
 
 #Region " Codigo Inicial "
 
-    Private Sub frmCapturador_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmCaptura_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lblStatusSensor.Text = ""
         lblStatusGeneral.Text = ""
         lCantCapturada = 0
@@ -41,7 +41,7 @@ Friend Class frmCaptura
         ' AxGrFinger must be assigned before the form loads. Both helpers share that one sensor
         ' control.
         oCaptura = New Capturadora(AxGrFinger)
-        oReconocimieto = New Reconocimiento(AxGrFinger)
+        oReconocimiento = New Reconocimiento(AxGrFinger)
         ' The helpers are created before capture starts, so their event handlers exist when the
         ' first reading arrives.
         oCaptura.InicializaCaptura()
@@ -75,7 +75,7 @@ Friend Class frmCaptura
             nRet = 1
         Else
             'Si existe una muestra realizo el proceso de comparación
-            nRet = oReconocimieto.ComparaTemplates(oHuella.Template, CType(HuellasCapturadas.Item(lCantCapturada), HuellaDigital).Template, nScore)
+            nRet = oReconocimiento.ComparaTemplates(oHuella.Template, CType(HuellasCapturadas.Item(lCantCapturada), HuellaDigital).Template, nScore)
 
             'Si las huellas son iguales las guardo, sino se descarta la capturada
             If nRet = 1 Then
@@ -142,12 +142,12 @@ Friend Class frmCaptura
 
     End Sub
 
-    Private Sub frmCapturador_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmCaptura_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' This runs on every close, including after a successful capture, when FinalizaCaptura has
         ' already been called once.
         oCaptura.FinalizaCaptura()
         oCaptura = Nothing
-        oReconocimieto = Nothing
+        oReconocimiento = Nothing
     End Sub
 
 #End Region

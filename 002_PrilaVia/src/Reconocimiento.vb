@@ -123,7 +123,7 @@ Public Class Reconocimiento
 
             ' This sets the probe that every Identify call below is compared against, so it must
             ' run before the loop.
-            retval = GrFingerX.IdentifyPrepare(tptBuscado.tpt, 0)
+            retval = GrFingerX.IdentifyPrepare(tptBuscado.tpt, GrFingerXLib.GRConstants.GR_DEFAULT_CONTEXT)
             If retval < 0 Then Return retval
 
             For i = 0 To (Plantillas.Count - 1)
@@ -139,12 +139,12 @@ Public Class Reconocimiento
                 End Try
 
                 If Not (tpt Is Nothing) Then
-                    retval = GrFingerX.Identify(tpt.tpt, score, 0)
+                    retval = GrFingerX.Identify(tpt.tpt, score, GrFingerXLib.GRConstants.GR_DEFAULT_CONTEXT)
                 End If
 
                 ' Any negative SDK code ends the search at once, and the remaining templates are
                 ' not tried.
-                If retval = 1 Then
+                If retval = GrFingerXLib.GRConstants.GR_MATCH Then
                     KeyIDFound = Plantillas.GetKey(i)
                     WriteLog("Se identifico con Plantilla: " & Plantillas.GetKey(i))
                     Return retval
@@ -171,7 +171,7 @@ Public Class Reconocimiento
             Return ERR_INVALID_TEMPLATE
         End If
 
-        retval = GrFingerX.Verify(Template1.tpt, Template2.tpt, score, 0)
+        retval = GrFingerX.Verify(Template1.tpt, Template2.tpt, score, GrFingerXLib.GRConstants.GR_DEFAULT_CONTEXT)
 
         Return retval
 
@@ -184,8 +184,8 @@ Public Class Reconocimiento
     Public Sub TemplateBuscado(ByRef Template1 As TTemplate, ByVal Tolerancia As Long)
         'Setear parametros
         If TemplateIsValid(Template1) = False Then Exit Sub
-        GrFingerX.SetIdentifyParameters(Tolerancia, 180, 0)
-        GrFingerX.IdentifyPrepare(Template1.tpt, 0)
+        GrFingerX.SetIdentifyParameters(Tolerancia, 180, GrFingerXLib.GRConstants.GR_DEFAULT_CONTEXT)
+        GrFingerX.IdentifyPrepare(Template1.tpt, GrFingerXLib.GRConstants.GR_DEFAULT_CONTEXT)
 
     End Sub
 
@@ -201,8 +201,8 @@ Public Class Reconocimiento
             Exit Function
         End If
 
-        retval = GrFingerX.Identify(Template2.tpt, score, 0)
-        If retval = 1 Then
+        retval = GrFingerX.Identify(Template2.tpt, score, GrFingerXLib.GRConstants.GR_DEFAULT_CONTEXT)
+        If retval = GrFingerXLib.GRConstants.GR_MATCH Then
             encontro = True
         Else
             encontro = False
