@@ -373,7 +373,7 @@ Module Main
     ' Envía la fecha de inicio del sistema para almacenarla en PUNTO.
     Private Sub EnvioFechaInicioSistema()
         Dim strurl As String = ""
-        Dim hecho_500 As Boolean = False
+        Dim hecho As Boolean = False
         Dim fechasys As Date = Nothing
         Dim strFechaSistema As String = ""
 
@@ -388,12 +388,12 @@ Module Main
                 ws_Fechas.Url = Mx_Def_Generales.VarDireccion & strurl & URLFechas
                 strFechaSistema = MxMd_Funciones.Fecha_Str(FechaHoraReal)
                 ws_Fechas.ActualizaFechaHorasTablaPunto(2, strFechaSistema, Mx_Def_Generales.NumPunto, Mx_Def_Generales.PassCliente)
-                hecho_500 = True
+                hecho = True
                 'Si se genera una excepcion es porque no actualizó y debe ir al siguiente que está en la colección
             Catch ex As Exception
-                hecho_500 = False
+                hecho = False
             End Try
-            If hecho_500 Then 'Ya hizola actualizacion exitosa 
+            If hecho Then 'Ya hizola actualizacion exitosa 
                 Exit For 'Si se hizo la actualizacion sale del ciclo
                 ' si no se genera una excepcion porque ya actualizó, entonces vuelve a ciclar pero el webservice no hace nada
             End If

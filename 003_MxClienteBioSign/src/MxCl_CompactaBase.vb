@@ -23,7 +23,7 @@ Public Class MxCl_CompactaBase
         confXML.EscribirLog(Mx_Def_Generales.DirLog, "-", 1)
         confXML.EscribirLog(Mx_Def_Generales.DirLog, "Se inicio el Proceso de Respaldo y Compactación de Base de Datos", 1)
 
-        Dim CompaceOk As Boolean
+        Dim CompactaOk As Boolean
         Dim CopiaRespOk As Boolean
         Dim EliminoOrigenOk As Boolean
 
@@ -38,16 +38,16 @@ Public Class MxCl_CompactaBase
             If Not Compacta(Mx_Def_Generales.FileBD, FileTMP, Mx_Def_Generales.PassBD) Then Throw New IOException("No se pudo compactar " & Mx_Def_Generales.FileBD)
             confXML.EscribirLog(Mx_Def_Generales.DirLog, "Se Compacto la Base de Datos en archivo TEMPORAL(TMP)", 1)
 
-            CompaceOk = True
+            CompactaOk = True
 
         Catch ex As Exception
             confXML.EscribirLog(Mx_Def_Generales.DirLog, "Error al Compactar Base de Datos - Interno", 1)
             confXML.EscribirLog(Mx_Def_Generales.DirLog, "Error: " + ex.Message, 1)
-            CompaceOk = False
+            CompactaOk = False
         End Try
 
         'Respaldo una Copia de la Base de Datos
-        If CompaceOk Then
+        If CompactaOk Then
             Try
                 If File.Exists(FileBACK) Then
                     File.Delete(FileBACK)
@@ -67,7 +67,7 @@ Public Class MxCl_CompactaBase
         End If
 
         'Elimino Base de Datos Original y copio la Compactada y elimino temporal
-        If CompaceOk And CopiaRespOk Then
+        If CompactaOk And CopiaRespOk Then
             Try
                 ' Delete followed by copy is not atomic. If the copy fails here, the database file
                 ' is gone and .BAK is the only full copy.
@@ -88,7 +88,7 @@ Public Class MxCl_CompactaBase
             End Try
         End If
 
-        If CompaceOk And CopiaRespOk And EliminoOrigenOk Then
+        If CompactaOk And CopiaRespOk And EliminoOrigenOk Then
             confXML.EscribirLog(Mx_Def_Generales.DirLog, "Se completo satisfactoriamente el proceso de respaldo y compactación", 1)
         Else
             confXML.EscribirLog(Mx_Def_Generales.DirLog, "Se presentaron errores el proceso de respaldo y compactación", 1)

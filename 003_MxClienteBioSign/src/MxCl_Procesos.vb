@@ -42,15 +42,15 @@ Public Class MxCl_Procesos
 
             Dim instancia_serv As Long = 0
 
-            Dim PRUEBAS As New MxWs_ValidadoresFecha.MxWs_ValidadoresFecha
+            Dim ws_Fechas As New MxWs_ValidadoresFecha.MxWs_ValidadoresFecha
 
-            PRUEBAS.Timeout = 5000
+            ws_Fechas.Timeout = 5000
 
             For Each host As String In confWS.HttpColeccion
-                PRUEBAS.Url = Mx_Def_Generales.VarDireccion & host & URLFechas
+                ws_Fechas.Url = Mx_Def_Generales.VarDireccion & host & URLFechas
 
 
-                instancia_serv = PRUEBAS.TraerInstanciaPunto(confWS.IDPunto, Mx_Def_Generales.PassCliente)
+                instancia_serv = ws_Fechas.TraerInstanciaPunto(confWS.IDPunto, Mx_Def_Generales.PassCliente)
                 Exit For
             Next
 
@@ -60,7 +60,7 @@ Public Class MxCl_Procesos
 
                 confWS.EscribirLogs("Se cerrara la aplicacion por no coincidir la instancia " & Mx_Def_Generales.NumeroInstancia & " con la instancia registrada " & instancia_serv, 1)
                 Try
-                    PRUEBAS.NotificaCierreInstanciaPunto(confWS.IDPunto, Mx_Def_Generales.PassCliente, Mx_Def_Generales.NumeroInstancia)
+                    ws_Fechas.NotificaCierreInstanciaPunto(confWS.IDPunto, Mx_Def_Generales.PassCliente, Mx_Def_Generales.NumeroInstancia)
                 Catch ex As Exception
 
                 End Try
@@ -334,14 +334,14 @@ Public Class MxCl_Procesos
         Dim Vuelta As Boolean = False
         Dim Direccion As String
         Dim MiConf As MxStdBioSign.MxCL_ConfXML
-        Dim prueba As New MxWs_ValidadoresFecha.MxWs_ValidadoresFecha
+        Dim ws_Fechas As New MxWs_ValidadoresFecha.MxWs_ValidadoresFecha
         MiConf = New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
 
         For Each Direccion In MiConf.HttpColeccion
             Try
 
-                prueba.Url = Mx_Def_Generales.VarDireccion & Direccion & URLFechas
-                If prueba.GetFozarActualizar(Mx_Def_Generales.VersionSW, MiConf.VersionUpgrade, Mx_Def_Generales.NumPunto, Mx_Def_Generales.PassCliente) Then
+                ws_Fechas.Url = Mx_Def_Generales.VarDireccion & Direccion & URLFechas
+                If ws_Fechas.GetFozarActualizar(Mx_Def_Generales.VersionSW, MiConf.VersionUpgrade, Mx_Def_Generales.NumPunto, Mx_Def_Generales.PassCliente) Then
                     Mx_Def_Generales.FlagForzarUp = True
                 Else
                     Mx_Def_Generales.FlagForzarUp = False
@@ -364,12 +364,12 @@ Public Class MxCl_Procesos
         Dim Vuelta As Boolean = False
         Dim Direccion As String
         Dim MiConf As MxStdBioSign.MxCL_ConfXML
-        Dim prueba As New MxWs_ValidadoresFecha.MxWs_ValidadoresFecha
+        Dim ws_Fechas As New MxWs_ValidadoresFecha.MxWs_ValidadoresFecha
         MiConf = New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
         For Each Direccion In MiConf.HttpColeccion
             Try
-                prueba.Url = Mx_Def_Generales.VarDireccion & Direccion & URLFechas
-                If prueba.GetForzarRepararBD(Mx_Def_Generales.NumPunto, Mx_Def_Generales.PassCliente) Then
+                ws_Fechas.Url = Mx_Def_Generales.VarDireccion & Direccion & URLFechas
+                If ws_Fechas.GetForzarRepararBD(Mx_Def_Generales.NumPunto, Mx_Def_Generales.PassCliente) Then
                     Mx_Def_Generales.FlagForzarBD = True
                 Else
                     Mx_Def_Generales.FlagForzarBD = False
@@ -570,15 +570,15 @@ Public Class MxCl_Procesos
 
                 Dim instancia_serv As Long = 0
 
-                Dim PRUEBAS As New MxWs_ValidadoresFecha.MxWs_ValidadoresFecha
+                Dim ws_Fechas As New MxWs_ValidadoresFecha.MxWs_ValidadoresFecha
 
-                PRUEBAS.Timeout = 5000
+                ws_Fechas.Timeout = 5000
 
                 For Each host As String In confWS.HttpColeccion
-                    PRUEBAS.Url = Mx_Def_Generales.VarDireccion & host & URLFechas
+                    ws_Fechas.Url = Mx_Def_Generales.VarDireccion & host & URLFechas
 
 
-                    instancia_serv = PRUEBAS.TraerInstanciaPunto(confWS.IDPunto, Mx_Def_Generales.PassCliente)
+                    instancia_serv = ws_Fechas.TraerInstanciaPunto(confWS.IDPunto, Mx_Def_Generales.PassCliente)
                     Exit For
                 Next
 
@@ -588,7 +588,7 @@ Public Class MxCl_Procesos
 
                     confWS.EscribirLogs("Se cerrara la aplicacion por no coincidir la instancia " & Mx_Def_Generales.NumeroInstancia & " con la instancia registrada " & instancia_serv, 1)
                     Try
-                        PRUEBAS.NotificaCierreInstanciaPunto(confWS.IDPunto, Mx_Def_Generales.PassCliente, Mx_Def_Generales.NumeroInstancia)
+                        ws_Fechas.NotificaCierreInstanciaPunto(confWS.IDPunto, Mx_Def_Generales.PassCliente, Mx_Def_Generales.NumeroInstancia)
                     Catch ex As Exception
 
                     End Try

@@ -11,7 +11,7 @@ Module MxFc_Calculos
         Dim dt_Atraso As Long
         Dim dt_Trabajado As Long
         Dim dt_Ausente As Long
-        Dim Mx_Har, Mx_Values As String
+        Dim Mx_Sql, Mx_Values As String
         Dim Mx_cmdSQL As OleDbCommand, Mx_Dta As OleDbDataAdapter
         Dim dtf_DataTable As New DataTable
         Dim ObjTransact As OleDbTransaction
@@ -28,9 +28,9 @@ Module MxFc_Calculos
         tm_Parametro = Nothing
 
         ' Datos Validos que se usaran 
-        Mx_Har = " SELECT * FROM mx13_reg_evento    "
-        Mx_Har += " WHERE mx13_id=?                 "
-        Mx_Dta = New OleDbDataAdapter(Mx_Har, obx_Coneccion)
+        Mx_Sql = " SELECT * FROM mx13_reg_evento    "
+        Mx_Sql += " WHERE mx13_id=?                 "
+        Mx_Dta = New OleDbDataAdapter(Mx_Sql, obx_Coneccion)
         Mx_Dta.MissingSchemaAction = MissingSchemaAction.AddWithKey
         Mx_Dta.SelectCommand.Parameters.Add("@mx13_id", Id_Registro)
         Mx_Dta.Fill(dtf_DataTable)
@@ -102,16 +102,16 @@ Module MxFc_Calculos
             End If
 
 
-            Mx_Har = " UPDATE  mx13_reg_evento           "
-            Mx_Har += " SET mx13_min_extras = ?,         "
-            Mx_Har += " mx13_min_trabajados = ?,         "
-            Mx_Har += " mx13_min_atraso     = ?,         "
-            Mx_Har += " mx13_min_ausente    = ? "
-            Mx_Har += " WHERE mx13_id = ?                "
+            Mx_Sql = " UPDATE  mx13_reg_evento           "
+            Mx_Sql += " SET mx13_min_extras = ?,         "
+            Mx_Sql += " mx13_min_trabajados = ?,         "
+            Mx_Sql += " mx13_min_atraso     = ?,         "
+            Mx_Sql += " mx13_min_ausente    = ? "
+            Mx_Sql += " WHERE mx13_id = ?                "
             Try
                 ' The connection must already be open. BeginTransaction fails on a closed one.
                 ObjTransact = obx_Coneccion.BeginTransaction()
-                Mx_cmdSQL = New OleDbCommand(Mx_Har, obx_Coneccion, ObjTransact)
+                Mx_cmdSQL = New OleDbCommand(Mx_Sql, obx_Coneccion, ObjTransact)
                 Mx_cmdSQL.Parameters.Add("@mx13_min_extras", dt_HorasExtra)
                 Mx_cmdSQL.Parameters.Add("@mx13_min_trabajados", dt_Trabajado)
                 Mx_cmdSQL.Parameters.Add("@mx13_min_atraso", dt_Atraso)

@@ -37,7 +37,7 @@ Partial Public Class MxFr_Display
     ''' </summary>
     Private Function Botonera(ByVal colBotones As Collection)
         Dim strNombreBoton As String
-        swicth_Paneles(Panel_Activo.Panel_Botones)
+        switch_Paneles(Panel_Activo.Panel_Botones)
         btnEntrada.Enabled = False
         BtnSalColacion.Enabled = False
         BtnEntColacion.Enabled = False
@@ -91,7 +91,7 @@ Partial Public Class MxFr_Display
 
         If verifica_secuenciaMarca(objFila, MarcaActual) = False Then
             Dim Qbotones As New Collection
-            swicth_Paneles(Panel_Activo.Panel_Botones)
+            switch_Paneles(Panel_Activo.Panel_Botones)
             ' With no lunch in the shift, verifica_secuenciaMarca can fail only for MX13_FH4, so
             ' only that case is handled.
             If IsDBNull(objFila("mx13_fh2_turno")) = True And IsDBNull(objFila("mx13_fh3_turno")) = True Then
@@ -202,7 +202,7 @@ Partial Public Class MxFr_Display
                 Case Horarios_Marcacion.Marcacion_Entrada_Colacion
                     If CDate(objFila("MX13_FH3")).AddMinutes(Tiempo_Marca) <= FechaHora Then
                         If IsDBNull(objFila("MX13_FH4")) = True Then
-                            swicth_Paneles(Panel_Activo.Panel_Botones)
+                            switch_Paneles(Panel_Activo.Panel_Botones)
                             Qbotones = New Collection
                             If IsDBNull(objFila("MX13_FH4")) = True Then Qbotones.Add("S")
                             Call Botonera(Qbotones)
@@ -220,7 +220,7 @@ Partial Public Class MxFr_Display
                     ' at 13:05 returns False.
                     If CDate(objFila("MX13_FH2")).AddMinutes(Tiempo_Marca) <= FechaHora Then
                         If IsDBNull(objFila("MX13_FH4")) = True Or IsDBNull(objFila("MX13_FH3")) = True Then
-                            swicth_Paneles(Panel_Activo.Panel_Botones)
+                            switch_Paneles(Panel_Activo.Panel_Botones)
                             Qbotones = New Collection
                             If IsDBNull(objFila("MX13_FH4")) = True Then
                                 Qbotones.Add("S")
@@ -253,7 +253,7 @@ Partial Public Class MxFr_Display
                 Case Horarios_Marcacion.Marcacion_Entrada
                     If CDate(objFila("MX13_FH1")).AddMinutes(Tiempo_Marca) <= FechaHora Then
                         If IsDBNull(objFila("MX13_FH4")) = True Or IsDBNull(objFila("MX13_FH3")) = True Or IsDBNull(objFila("MX13_FH2")) = True Then
-                            swicth_Paneles(Panel_Activo.Panel_Botones)
+                            switch_Paneles(Panel_Activo.Panel_Botones)
                             Qbotones = New Collection
                             If IsDBNull(objFila("MX13_FH4")) = True Then
                                 Qbotones.Add("S")

@@ -55,7 +55,7 @@ Partial Public Class MxFr_Display
 
     Private Sub DisplayLectura()
 
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
 
         Retorna_MSG("ST")
 
@@ -63,14 +63,14 @@ Partial Public Class MxFr_Display
 
     Private Sub DisplayMensaje(ByVal Mensaje As String)
 
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
         LblMensaje.Text = Mensaje
 
     End Sub
 
     Private Sub DisplayRegistro()
 
-        swicth_Paneles(Panel_Activo.Panel_Botones)
+        switch_Paneles(Panel_Activo.Panel_Botones)
 
     End Sub
 

@@ -12,7 +12,7 @@ Partial Public Class MxFr_Display
     Private Function Existe_Huella_BD(ByVal Template As TTemplate, ByRef cnBaseAux As OleDb.OleDbConnection) As Long
         Dim _TemplateBuscado As TTemplate
         Dim Tiempo As Integer
-        Dim mxDefxRec As MxCL_ConfXML
+        Dim ConfXML As MxCL_ConfXML
         Dim comando As OleDb.OleDbCommand
         Dim ClsPuntaje As MxCl_PuntajeHuella
         Dim objReader As OleDb.OleDbDataReader
@@ -28,12 +28,12 @@ Partial Public Class MxFr_Display
         ' Asigna la Huella que se quiere reconocer
         _TemplateBuscado = Template
         Huellas = 0
-        mxDefxRec = New MxCL_ConfXML(FileConf)
+        ConfXML = New MxCL_ConfXML(FileConf)
         TiempoReconocimiento = 0
         FechaHra = Now
-        mxDefxRec.EscribirLog(DirLog, "------------------------------------------------------", 1)
-        mxDefxRec.EscribirLog(DirLog, "Fecha Hora Servidor: " & CStr(FechaHoraReal()), 1)
-        mxDefxRec.EscribirLog(DirLog, "Se inicia el reconocimiento en la base de datos.", 1)
+        ConfXML.EscribirLog(DirLog, "------------------------------------------------------", 1)
+        ConfXML.EscribirLog(DirLog, "Fecha Hora Servidor: " & CStr(FechaHoraReal()), 1)
+        ConfXML.EscribirLog(DirLog, "Se inicia el reconocimiento en la base de datos.", 1)
         ' Asigna el umbral para la identificacion
         oReconocimiento.TemplateBuscado(_TemplateBuscado, Tolerancia)
         sql = " SELECT mx03_id,MX01_ID,MX03_HUELLA,MX03_IDDEDO  " & _
@@ -62,13 +62,13 @@ Partial Public Class MxFr_Display
                     ClsPuntaje.IdDedo = objReader.Item("MX03_IDDEDO")
                     ClsPuntaje.PuntajeAcumulado = PuntajeHuella
                     ClsPuntaje.NumEncuentro = 1
-                    mxDefxRec.EscribirLog(DirLog, "Reconocio Persona ID: " & objReader.Item("MX01_ID") & ", Dedo:" & objReader.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ClsPuntaje.NumEncuentro & ", Puntaje: " & PuntajeHuella, 1)
+                    ConfXML.EscribirLog(DirLog, "Reconocio Persona ID: " & objReader.Item("MX01_ID") & ", Dedo:" & objReader.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ClsPuntaje.NumEncuentro & ", Puntaje: " & PuntajeHuella, 1)
                     ColdePuntajes.Add(objReader.Item("MX01_ID") & "," & objReader.Item("MX03_IDDEDO"), ClsPuntaje)
                 Else
                     ClsPuntaje = ColdePuntajes.Item(objReader.Item("MX01_ID") & "," & objReader.Item("MX03_IDDEDO"))
                     ClsPuntaje.PuntajeAcumulado += PuntajeHuella
                     ClsPuntaje.NumEncuentro += 1
-                    mxDefxRec.EscribirLog(DirLog, "Reconocio Persona ID: " & objReader.Item("MX01_ID") & ", Dedo:" & objReader.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ClsPuntaje.NumEncuentro & ", Puntaje: " & PuntajeHuella, 1)
+                    ConfXML.EscribirLog(DirLog, "Reconocio Persona ID: " & objReader.Item("MX01_ID") & ", Dedo:" & objReader.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ClsPuntaje.NumEncuentro & ", Puntaje: " & PuntajeHuella, 1)
                 End If
             End If
         Loop
@@ -82,7 +82,7 @@ Partial Public Class MxFr_Display
         Tiempo = CInt(Ellapsed.TotalMilliseconds)
         TiempoReconocimiento += Tiempo
 
-        mxDefxRec.EscribirLog(DirLog, "Tiempo Reconocimiento: " & CStr(TiempoReconocimiento) & "ms , en un Universo de: " & Huellas & " huellas", 1)
+        ConfXML.EscribirLog(DirLog, "Tiempo Reconocimiento: " & CStr(TiempoReconocimiento) & "ms , en un Universo de: " & Huellas & " huellas", 1)
 
         Puntaje = 0
         ' The highest accumulated entry wins. Because the test is <=, a tie goes to the entry
@@ -99,12 +99,12 @@ Partial Public Class MxFr_Display
 
         ' An ID of 0 means no identification; only positive IDs are reported as recognised.
         If ValorePersonaID > 0 Then
-            mxDefxRec.EscribirLog(DirLog, "El resultado del Reconocimiento Fue la Persona ID: " & ValorePersonaID, 1)
-            mxDefxRec.EscribirLog(DirLog, "Con un puntaje total acumulado de: " & Puntaje, 1)
+            ConfXML.EscribirLog(DirLog, "El resultado del Reconocimiento Fue la Persona ID: " & ValorePersonaID, 1)
+            ConfXML.EscribirLog(DirLog, "Con un puntaje total acumulado de: " & Puntaje, 1)
         Else
-            mxDefxRec.EscribirLog(DirLog, "No fue posible identificar la huella en la Base de Datos.", 1)
+            ConfXML.EscribirLog(DirLog, "No fue posible identificar la huella en la Base de Datos.", 1)
         End If
-        mxDefxRec = Nothing
+        ConfXML = Nothing
         objReader = Nothing
         Return ValorePersonaID
     End Function

@@ -42,7 +42,7 @@ Partial Public Class MxFr_Display
         Obj_RegEventos = New MxCl_RegEventos(cnbase)
 
         ApagaTimerAccion()
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
 
         Try
             Dim Fh1, Fh2, Fh3, Fh4
@@ -133,7 +133,7 @@ Partial Public Class MxFr_Display
         Obj_RegEventos = New MxCl_RegEventos(cnbase)
 
         ApagaTimerAccion()
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
         Try
 
             Dim Fh1, Fh2, Fh3, Fh4
@@ -243,7 +243,7 @@ Partial Public Class MxFr_Display
         Me.BtnEntColacion.Enabled = False
         Me.BtnSalida.Enabled = True
         Me.btnEntrada.Enabled = True
-        swicth_Paneles(Panel_Activo.Panel_Botones)
+        switch_Paneles(Panel_Activo.Panel_Botones)
         Me.tmrIngreso.Enabled = True
 
     End Sub

@@ -11,7 +11,7 @@ Partial Public Class MxFr_Display2
     ''' codes are skipped, and an empty collection leaves all four disabled.
     ''' </summary>
     Private Function Botonera(ByVal colBotones As Collection)
-        swicth_Paneles(Panel_Activo.Panel_Botones)
+        switch_Paneles(Panel_Activo.Panel_Botones)
         btnEntrada.Enabled = False
         BtnSalColacion.Enabled = False
         BtnEntColacion.Enabled = False
@@ -73,7 +73,7 @@ Partial Public Class MxFr_Display2
         Dim Resultado As Boolean = False
         If Not verifica_secuenciaMarca(objFila, MarcaActual) Then
             Dim coleccionBotones As New Collection
-            swicth_Paneles(Panel_Activo.Panel_Botones)
+            switch_Paneles(Panel_Activo.Panel_Botones)
 
             ' A shift with neither lunch time set has only entry and exit.
             If (IsDBNull(objFila.Item("mx13_fh2_turno")) And IsDBNull(objFila.Item("mx13_fh3_turno"))) Then
@@ -214,7 +214,7 @@ Partial Public Class MxFr_Display2
                     ' recorded punch; an earlier repeat returns False.
                     If CDate(objFila.Item("MX13_FH3")).AddMinutes(Tiempo_Marca) <= FechaHora Then
                         If IsDBNull(objFila.Item("MX13_FH4")) Then
-                            swicth_Paneles(Panel_Activo.Panel_Botones)
+                            switch_Paneles(Panel_Activo.Panel_Botones)
                             Dim coleccionBotones As New Collection
                             If IsDBNull(objFila.Item("MX13_FH4")) Then
                                 coleccionBotones.Add("S")
@@ -231,7 +231,7 @@ Partial Public Class MxFr_Display2
                 Case Horarios_Marcacion.Marcacion_Salida_Colacion
                     If CDate(objFila.Item("MX13_FH2")).AddMinutes(Tiempo_Marca) <= FechaHora Then
                         If IsDBNull(objFila.Item("MX13_FH4")) Or IsDBNull(objFila.Item("MX13_FH3")) Then
-                            swicth_Paneles(Panel_Activo.Panel_Botones)
+                            switch_Paneles(Panel_Activo.Panel_Botones)
                             Dim coleccionBotones As New Collection
                             If IsDBNull(objFila.Item("MX13_FH4")) Then
                                 coleccionBotones.Add("S")
@@ -267,7 +267,7 @@ Partial Public Class MxFr_Display2
                 Case Horarios_Marcacion.Marcacion_Entrada
                     If CDate(objFila.Item("MX13_FH1")).AddMinutes(Tiempo_Marca) <= FechaHora Then
                         If IsDBNull(objFila.Item("MX13_FH4")) Or IsDBNull(objFila.Item("MX13_FH3")) Or IsDBNull(objFila.Item("MX13_FH2")) Then
-                            swicth_Paneles(Panel_Activo.Panel_Botones)
+                            switch_Paneles(Panel_Activo.Panel_Botones)
                             Dim coleccionBotones As New Collection
                             If IsDBNull(objFila.Item("MX13_FH4")) Then
                                 coleccionBotones.Add("S")
@@ -347,7 +347,7 @@ Partial Public Class MxFr_Display2
 
 #End Region
 
-#Region " CÃ³digo generado por el DiseÃ±ador de Windows Forms "
+#Region " Código generado por el Diseñador de Windows Forms "
 
 
 

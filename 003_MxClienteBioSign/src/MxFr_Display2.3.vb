@@ -288,16 +288,16 @@ Partial Public Class MxFr_Display2
     End Sub
 
     Private Sub DisplayLectura()
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
         Retorna_MSG("ST")
     End Sub
 
     Private Sub DisplayMensaje(ByVal Mensaje As String)
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
         LblMensaje.Text = Mensaje
     End Sub
     Private Sub DisplayRegistro()
-        swicth_Paneles(Panel_Activo.Panel_Botones)
+        switch_Paneles(Panel_Activo.Panel_Botones)
     End Sub
 #End Region
     ''' <summary>
@@ -372,12 +372,12 @@ Partial Public Class MxFr_Display2
     Private Sub mnuForzeSin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If FlagSincronizando = True Then Exit Sub
         oProcesos.ApagarTimer()
-        Dim obstclsA As MxStdBioSign.MxCL_ConfXML
-        obstclsA = New MxStdBioSign.MxCL_ConfXML(FileConf)
-        obstclsA.GrabaValoresXML(FileConf, "SHOWDIALOGSYNC", "1")
+        Dim ConfXML As MxStdBioSign.MxCL_ConfXML
+        ConfXML = New MxStdBioSign.MxCL_ConfXML(FileConf)
+        ConfXML.GrabaValoresXML(FileConf, "SHOWDIALOGSYNC", "1")
         oProcesos.Sincronizar()
         oProcesos.FechasdeProceso()
-        obstclsA.GrabaValoresXML(FileConf, "SHOWDIALOGSYNC", "0")
+        ConfXML.GrabaValoresXML(FileConf, "SHOWDIALOGSYNC", "0")
         oProcesos.EncenderTimer()
     End Sub
 
@@ -422,12 +422,12 @@ Partial Public Class MxFr_Display2
 
     Private Sub mnuAcerca_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
-        Dim sm_Acercad As MxFr_AcercaDe
+        Dim frmAcerca As MxFr_AcercaDe
 
-        sm_Acercad = New MxFr_AcercaDe
-        sm_Acercad.ShowDialog()
-        sm_Acercad.Dispose()
-        sm_Acercad = Nothing
+        frmAcerca = New MxFr_AcercaDe
+        frmAcerca.ShowDialog()
+        frmAcerca.Dispose()
+        frmAcerca = Nothing
     End Sub
 
 #End Region
@@ -483,14 +483,14 @@ Partial Public Class MxFr_Display2
     ''' </summary>
     Sub Imprimir(ByVal Variable As String, ByVal Valor As String)
         Dim PrinterName As String
-        Dim ObjMXlConfes As New MxStdBioSign.MxCL_ConfXML(FileConf)
+        Dim oConf As New MxStdBioSign.MxCL_ConfXML(FileConf)
         Dim outFile As IntPtr
         Dim binWriter As System.IO.StreamWriter
         Dim fs As System.IO.FileStream
         Dim pFD As SECURITY_ATTRIBUTES
 
 
-        PrinterName = ObjMXlConfes.ExtraerValoresXML(FileConf, "IMPRESORA")
+        PrinterName = oConf.ExtraerValoresXML(FileConf, "IMPRESORA")
 
 
         If ((PrinterName = "") Or (PrinterName = Nothing)) Then

@@ -83,7 +83,7 @@ Partial Public Class MxFr_Display2
 
         ' Hiding the button panel first makes MxFr_Display_KeyDown ignore digit keys until the
         ' buttons are shown again, so one key press gives one mark.
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
 
         ' INGRESA LA ENTRADA NORMAL !!
         Dim TH1, TH2, TH3, TH4 As Object
@@ -242,7 +242,7 @@ Partial Public Class MxFr_Display2
 
         ApagaTimerAccion()
 
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
 
         ' INGRESA LA SALIDA NORMAL !!
         Dim TH1, TH2, TH3, TH4 As Object
@@ -511,12 +511,12 @@ Partial Public Class MxFr_Display2
 
         If Tipo = False Then
 
-            Call swicth_Paneles(Panel_Activo.Panel_Mensaje)
+            Call switch_Paneles(Panel_Activo.Panel_Mensaje)
             Call Retorna_MSG("E")
 
         Else
 
-            Call swicth_Paneles(Panel_Activo.Panel_Botones)
+            Call switch_Paneles(Panel_Activo.Panel_Botones)
             tmrIngreso.Enabled = True
 
         End If
@@ -533,7 +533,7 @@ Partial Public Class MxFr_Display2
         BtnSalida.Enabled = True
         btnEntrada.Enabled = True
 
-        swicth_Paneles(Panel_Activo.Panel_Botones)
+        switch_Paneles(Panel_Activo.Panel_Botones)
 
         tmrIngreso.Enabled = True
 
@@ -544,7 +544,7 @@ Partial Public Class MxFr_Display2
     ''' PnlBtn.Visible. LblMensaje is blanked in both cases, so message text must be set after this
     ''' call.
     ''' </summary>
-    Public Function swicth_Paneles(ByVal Panel As Panel_Activo)
+    Public Function switch_Paneles(ByVal Panel As Panel_Activo)
 
         Select Case Panel
 

@@ -24,7 +24,7 @@ Partial Public Class MxFr_Display3
     ''' collection leaves all four disabled, and an unknown code is ignored.
     ''' </summary>
     Private Function Botonera(ByVal colBotones As Collection)
-        swicth_Paneles(Panel_Activo.Panel_Botones)
+        switch_Paneles(Panel_Activo.Panel_Botones)
         Me.btnEntrada.Enabled = False
         Me.BtnSalColacion.Enabled = False
         Me.BtnEntColacion.Enabled = False
@@ -89,7 +89,7 @@ Partial Public Class MxFr_Display3
         proceso_decisionSecuencia = False
         If Not verifica_secuenciaMarca(objFila, MarcaActual) Then
             Dim Colbotones As New Collection
-            swicth_Paneles(Panel_Activo.Panel_Botones)
+            switch_Paneles(Panel_Activo.Panel_Botones)
             ' With both shift lunch times empty, the day has no lunch. Only an exit gets buttons
             ' here, so any other punch ends with every button disabled.
             If IsDBNull(objFila("mx13_fh2_turno")) And IsDBNull(objFila("mx13_fh3_turno")) Then
@@ -235,7 +235,7 @@ Partial Public Class MxFr_Display3
                     If CDate(objFila.Item("MX13_FH3")).AddMinutes(Tiempo_Marca) <= FechaHora Then
                         'Evaluamos la posibilidad que quiera marcar Salida
                         If IsDBNull(objFila.Item("MX13_FH4")) Then
-                            swicth_Paneles(Panel_Activo.Panel_Botones)
+                            switch_Paneles(Panel_Activo.Panel_Botones)
                             Dim ColBtn As New Collection
                             If IsDBNull(objFila.Item("MX13_FH4")) Then
                                 ColBtn.Add("S") 'Botones que pide habilitar el funcionario sobre el horario
@@ -254,7 +254,7 @@ Partial Public Class MxFr_Display3
                     If CDate(objFila.Item("MX13_FH2")).AddMinutes(Tiempo_Marca) <= FechaHora Then
 
                         If IsDBNull(objFila.Item("MX13_FH4")) Or IsDBNull(objFila.Item("MX13_FH3")) Then
-                            swicth_Paneles(Panel_Activo.Panel_Botones)
+                            switch_Paneles(Panel_Activo.Panel_Botones)
                             Dim ColBtn As New Collection
                             If IsDBNull(objFila.Item("MX13_FH4")) Then
                                 ColBtn.Add("S") 'Botones que pide habilitar el funcionario sobre el horario
@@ -290,7 +290,7 @@ Partial Public Class MxFr_Display3
                     If CDate(objFila.Item("MX13_FH1")).AddMinutes(Tiempo_Marca) <= FechaHora Then
 
                         If IsDBNull(objFila.Item("MX13_FH4")) Or IsDBNull(objFila.Item("MX13_FH3")) Or IsDBNull(objFila.Item("MX13_FH2")) Then
-                            swicth_Paneles(Panel_Activo.Panel_Botones)
+                            switch_Paneles(Panel_Activo.Panel_Botones)
                             Dim ColBtn As New Collection
                             If IsDBNull(objFila.Item("MX13_FH4")) Then
                                 ColBtn.Add("S") 'Botones que pide habilitar el funcionario sobre el horario

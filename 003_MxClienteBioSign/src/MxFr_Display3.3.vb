@@ -55,11 +55,11 @@ Partial Public Class MxFr_Display3
         Dim PuntajeTotal As Double = 0
         Dim IDPers As Long = 0
 
-        Dim ConfXME As New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
+        Dim ConfXML As New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
         Dim tiempoTotal As Double = 0
         Dim TiempoiniRecon As DateTime
         Dim TiempofinRecon As DateTime
-        Dim tiempopartcial As TimeSpan
+        Dim tiempoparcial As TimeSpan
         Dim milli As Integer
 
         ' LeyendoHuellas is raised only for the time the in-memory table is being scanned and is
@@ -69,9 +69,9 @@ Partial Public Class MxFr_Display3
         'Instanciacion de Objetos
         TiempoiniRecon = Now
 
-        ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "------------------------------------------------------", 1)
-        ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Fecha Hora Servidor: " & Mx_Def_Generales.FechaHoraReal, 1)
-        ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Se inicia el reconocimiento en la Memoria.", 1)
+        ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "------------------------------------------------------", 1)
+        ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Fecha Hora Servidor: " & Mx_Def_Generales.FechaHoraReal, 1)
+        ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Se inicia el reconocimiento en la Memoria.", 1)
 
         'Ajusto tolerancia de reconocimiento
         oReconocimiento.TemplateBuscado(TemplateAux, Mx_Def_Generales.Tolerancia)
@@ -92,23 +92,23 @@ Partial Public Class MxFr_Display3
                     ObjPuntaje.PuntajeAcumulado = PuntajeRecon
                     ObjPuntaje.NumEncuentro = 1
                     'Ingreso de Nuevo Objeto 
-                    ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Reconocio Persona ID: " & Linea.Item("MX01_ID") & ", Dedo:" & Linea.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ObjPuntaje.NumEncuentro & ", Puntaje: " & PuntajeRecon, 1)
+                    ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Reconocio Persona ID: " & Linea.Item("MX01_ID") & ", Dedo:" & Linea.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ObjPuntaje.NumEncuentro & ", Puntaje: " & PuntajeRecon, 1)
                     arrRecon.Add(Linea.Item("MX01_ID") & "," & Linea.Item("MX03_IDDEDO"), ObjPuntaje)
                 Else
                     ObjPuntaje = arrRecon(Linea.Item("MX01_ID") & "," & Linea.Item("MX03_IDDEDO")) 'carga puntaje de persona
                     ObjPuntaje.PuntajeAcumulado += PuntajeRecon
                     ObjPuntaje.NumEncuentro += 1
-                    ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Reconocio Persona ID: " & Linea.Item("MX01_ID") & ", Dedo:" & Linea.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ObjPuntaje.NumEncuentro & ", Puntaje: " & PuntajeRecon, 1)
+                    ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Reconocio Persona ID: " & Linea.Item("MX01_ID") & ", Dedo:" & Linea.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ObjPuntaje.NumEncuentro & ", Puntaje: " & PuntajeRecon, 1)
                 End If
             End If
         Next
 
         'Fin de proceso  
         TiempofinRecon = Now
-        tiempopartcial = TiempofinRecon.Subtract(TiempoiniRecon)
-        milli = tiempopartcial.TotalMilliseconds
+        tiempoparcial = TiempofinRecon.Subtract(TiempoiniRecon)
+        milli = tiempoparcial.TotalMilliseconds
         tiempoTotal += milli
-        ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Tiempo Reconocimiento: " & tiempoTotal & "ms , en un Universo de: " & Mx_Def_Generales.Huellas.Rows.Count & " huellas", 1)
+        ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Tiempo Reconocimiento: " & tiempoTotal & "ms , en un Universo de: " & Mx_Def_Generales.Huellas.Rows.Count & " huellas", 1)
 
         ' Picks the person/finger entry with the highest summed score. Because the test is <=, a
         ' tie goes to the entry visited later in the list's string key order. An entry summing to
@@ -126,12 +126,12 @@ Partial Public Class MxFr_Display3
         Mx_Def_Generales.LeyendoHuellas = False
         ' Zero means no match. Callers must treat 0 as not identified, not as a person ID.
         If IDPers > 0 Then
-            ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "El resultado del Reconocimiento Fue la Persona ID: " & CStr(IDPers), 1)
-            ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Con un puntaje total acumulado de: " & PuntajeTotal, 1)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "El resultado del Reconocimiento Fue la Persona ID: " & CStr(IDPers), 1)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Con un puntaje total acumulado de: " & PuntajeTotal, 1)
         Else
-            ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "No fue posible identificar la huella en Memoria RAM.", 1)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "No fue posible identificar la huella en Memoria RAM.", 1)
         End If
-        ConfXME = Nothing
+        ConfXML = Nothing
 
         Return IDPers
 
@@ -148,23 +148,23 @@ Partial Public Class MxFr_Display3
         'Reconocimiento
         Dim PuntajeTotal As Double = 0
 
-        Dim ConfXME As MxStdBioSign.MxCL_ConfXML
+        Dim ConfXML As MxStdBioSign.MxCL_ConfXML
         Dim tiempoTotal As Double = 0
         Dim TiempoiniRecon As DateTime
         Dim TiempofinRecon As DateTime
-        Dim tiempopartcial As TimeSpan
+        Dim tiempoparcial As TimeSpan
         Dim milli As Integer
 
         Dim IDPers As Long = 0
         Dim contHuellas As Long = 0
         Dim arrRecon As New SortedList
         'Instanciacion de Objetos
-        ConfXME = New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
+        ConfXML = New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
         TiempoiniRecon = Now
 
-        ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "------------------------------------------------------", 1)
-        ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Fecha Hora Servidor: " & Mx_Def_Generales.FechaHoraReal, 1)
-        ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Se inicia el reconocimiento en la base de datos.", 1)
+        ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "------------------------------------------------------", 1)
+        ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Fecha Hora Servidor: " & Mx_Def_Generales.FechaHoraReal, 1)
+        ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Se inicia el reconocimiento en la base de datos.", 1)
 
         'Ajusto tolerancia de reconocimiento
         oReconocimiento.TemplateBuscado(TemplateAux, Mx_Def_Generales.Tolerancia)
@@ -197,13 +197,13 @@ Partial Public Class MxFr_Display3
                     ObjPuntaje.PuntajeAcumulado = PuntajeRecon
                     ObjPuntaje.NumEncuentro = 1
                     'Ingreso de Nuevo Objeto 
-                    ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Reconocio Persona ID: " & reader.Item("MX01_ID") & ", Dedo:" & reader.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ObjPuntaje.NumEncuentro & ", Puntaje: " & PuntajeRecon, 1)
+                    ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Reconocio Persona ID: " & reader.Item("MX01_ID") & ", Dedo:" & reader.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ObjPuntaje.NumEncuentro & ", Puntaje: " & PuntajeRecon, 1)
                     arrRecon.Add(reader.Item("MX01_ID") & "," & reader.Item("MX03_IDDEDO"), ObjPuntaje)
                 Else
                     ObjPuntaje = arrRecon(reader.Item("MX01_ID") & "," & reader.Item("MX03_IDDEDO")) 'carga puntaje de persona
                     ObjPuntaje.PuntajeAcumulado += PuntajeRecon
                     ObjPuntaje.NumEncuentro += 1
-                    ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Reconocio Persona ID: " & reader.Item("MX01_ID") & ", Dedo:" & reader.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ObjPuntaje.NumEncuentro & ", Puntaje: " & PuntajeRecon, 1)
+                    ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Reconocio Persona ID: " & reader.Item("MX01_ID") & ", Dedo:" & reader.Item("MX03_IDDEDO") & ", Num. Encuentro:" & ObjPuntaje.NumEncuentro & ", Puntaje: " & PuntajeRecon, 1)
                 End If
             End If
         End While
@@ -212,10 +212,10 @@ Partial Public Class MxFr_Display3
 
         'Fin de proceso  
         TiempofinRecon = Now
-        tiempopartcial = TiempofinRecon.Subtract(TiempoiniRecon)
-        milli = tiempopartcial.TotalMilliseconds
+        tiempoparcial = TiempofinRecon.Subtract(TiempoiniRecon)
+        milli = tiempoparcial.TotalMilliseconds
         tiempoTotal += milli
-        ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Tiempo Reconocimiento: " & tiempoTotal & "ms , en un Universo de: " & contHuellas & " huellas", 1)
+        ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Tiempo Reconocimiento: " & tiempoTotal & "ms , en un Universo de: " & contHuellas & " huellas", 1)
 
         ' Same selection rule as the memory search. Ties go to the later key, and 0 is returned
         ' when nothing matched.
@@ -228,12 +228,12 @@ Partial Public Class MxFr_Display3
         arrRecon = Nothing
         Template = Nothing
         If IDPers > 0 Then
-            ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "El resultado del Reconocimiento Fue la Persona ID: " & CStr(IDPers), 1)
-            ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Con un puntaje total acumulado de: " & CStr(PuntajeTotal), 1)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "El resultado del Reconocimiento Fue la Persona ID: " & CStr(IDPers), 1)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Con un puntaje total acumulado de: " & CStr(PuntajeTotal), 1)
         Else
-            ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "No fue posible identificar la huella en la Base de Datos.", 1)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "No fue posible identificar la huella en la Base de Datos.", 1)
         End If
-        ConfXME = Nothing
+        ConfXML = Nothing
         reader = Nothing
         Return IDPers
     End Function
@@ -257,11 +257,11 @@ Partial Public Class MxFr_Display3
             cmd.ExecuteNonQuery()
             cmd = Nothing
         Catch ex As Exception
-            Dim ConfXME As New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
-            ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "-", 1)
-            ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Error al registrar ultima fecha de uso de huellas", 1)
-            ConfXME.EscribirLog(Mx_Def_Generales.DirLog, "Error : " & ex.Message, 1)
-            ConfXME = Nothing
+            Dim ConfXML As New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "-", 1)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Error al registrar ultima fecha de uso de huellas", 1)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Error : " & ex.Message, 1)
+            ConfXML = Nothing
         End Try
     End Sub
 
@@ -393,17 +393,17 @@ Partial Public Class MxFr_Display3
     End Sub
 
     Private Sub DisplayLectura()
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
         Call Retorna_MSG("ST")
     End Sub
 
     Private Sub DisplayMensaje(ByVal Mensaje As String)
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
         Me.LblMensaje.Text = Mensaje
     End Sub
 
     Private Sub DisplayRegistro()
-        swicth_Paneles(Panel_Activo.Panel_Botones)
+        switch_Paneles(Panel_Activo.Panel_Botones)
     End Sub
 
     Private Sub mnuMarcacionClave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuMarcacionClave.Click

@@ -57,7 +57,7 @@ Partial Public Class MxFr_Display3
             Conexion.Open()
             If Persona = 0 AndAlso Lectura.Template.Size > 0 Then Persona = Existe_Huella_BD(Lectura.Template, Conexion)
             If Persona = 0 Then
-                swicth_Paneles(Panel_Activo.Panel_Mensaje)
+                switch_Paneles(Panel_Activo.Panel_Mensaje)
                 Retorna_MSG("NR")
                 Fin_Marcacion()
             Else
@@ -143,9 +143,9 @@ Partial Public Class MxFr_Display3
 
         If Tipo = False Then
             Retorna_MSG("E")
-            swicth_Paneles(Panel_Activo.Panel_Mensaje)
+            switch_Paneles(Panel_Activo.Panel_Mensaje)
         Else
-            swicth_Paneles(Panel_Activo.Panel_Botones)
+            switch_Paneles(Panel_Activo.Panel_Botones)
             tmrIngreso.Enabled = True
         End If
 
@@ -155,7 +155,7 @@ Partial Public Class MxFr_Display3
     ''' Both branches clear LblMensaje. Any message must therefore be set after the switch, as the
     ''' click handlers do with Retorna_MSG.
     ''' </summary>
-    Protected Function swicth_Paneles(ByVal Panel As Panel_Activo)
+    Protected Function switch_Paneles(ByVal Panel As Panel_Activo)
         Select Case Panel
             Case Panel_Activo.Panel_Botones
                 Me.LblMensaje.Text = ""
@@ -355,7 +355,7 @@ Partial Public Class MxFr_Display3
         pnlHuella.Visible = False
         objPersonal = New MxCL_Personal(IdPersona, cnbase)
         If objPersonal.IdPersonal = 0 Then
-            swicth_Paneles(Panel_Activo.Panel_Mensaje)
+            switch_Paneles(Panel_Activo.Panel_Mensaje)
             Retorna_MSG("NR")
             Fin_Marcacion()
             Exit Sub
@@ -377,7 +377,7 @@ Partial Public Class MxFr_Display3
         Id_RegistroEvento = 0
         If TA = 0 Then
             Me.lblTurno.Text = "Usted no tiene registro"
-            swicth_Paneles(Panel_Activo.Panel_Mensaje)
+            switch_Paneles(Panel_Activo.Panel_Mensaje)
             If UCase(RegAsig) = "NO" Then
                 objEvento.Fecha_Server = FechaHora
                 objEvento.FechaHoraServer = Mx_Def_Generales.FechaHoraServer
@@ -438,7 +438,7 @@ Partial Public Class MxFr_Display3
     End Sub
 
     Private Sub Marcacion_Repetida()
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
         Retorna_MSG("MR")
         Fin_Marcacion()
     End Sub
@@ -469,7 +469,7 @@ Partial Public Class MxFr_Display3
         Dim cnbase As New OleDbConnection(strCon)
         cnbase.Open()
         ApagaTimerAccion()
-        swicth_Paneles(Panel_Activo.Panel_Mensaje)
+        switch_Paneles(Panel_Activo.Panel_Mensaje)
         Try
             Dim Turnos As Object() = {objAsigna.mx10_FH1, objAsigna.mx10_FH2, objAsigna.mx10_FH3, objAsigna.mx10_FH4}
             Dim Marcas(3) As Object

@@ -98,19 +98,19 @@ Module MxMd_Funciones
     ''' </summary>
     Public Function Trae_IdPersonal(ByVal PathXML As String, ByVal Rut As String, ByVal IdCliente As String) As Object
         Dim Cont As Integer = 0
-        Dim NumLupa As Integer = 1
+        Dim NumHttp As Integer = 1
 
         Dim idPersonalServer As String
 
 
         Do
-            idPersonalServer = Busca_Server_idPersonal(Rut, IdCliente, MxMd_Funciones.ExtraerValoresXML(PathXML, "HTTP" + NumLupa.ToString))
+            idPersonalServer = Busca_Server_idPersonal(Rut, IdCliente, MxMd_Funciones.ExtraerValoresXML(PathXML, "HTTP" + NumHttp.ToString))
             If idPersonalServer <> "-1" Then
                 Cont = 1
                 Exit Do
             End If
-            NumLupa += 1
-        Loop Until NumLupa > 4
+            NumHttp += 1
+        Loop Until NumHttp > 4
 
 
         If Cont = 0 Then
@@ -144,15 +144,15 @@ Module MxMd_Funciones
     End Function
 
     Public Sub Corrigue_RegEventos(ByVal fechaActualizacion As DateTime)
-        Dim objConn3 As New Oledb.OleDbConnection
+        Dim objConn As New Oledb.OleDbConnection
         Dim da As Oledb.OleDbDataAdapter
         Dim dt As New DataTable
         Dim dr As DataRow
         Dim maximoNumFault As DateTime = "08/10/2008 00:00:00"
 
         Dim Confxml As New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
-        objConn3.ConnectionString = Mx_Def_Generales.strCon
-        objConn3.Open()
+        objConn.ConnectionString = Mx_Def_Generales.strCon
+        objConn.Open()
         Confxml.EscribirLog(Mx_Def_Generales.DirLog, "**************************************************", 1)
         Confxml.EscribirLog(Mx_Def_Generales.DirLog, "Se procede con el patch de correccion de RegEvento", 1)
         Try
@@ -170,7 +170,7 @@ Module MxMd_Funciones
             sql += "MX13_REG_EVENTO.MX13_FH3_REAL>=?) "
             sql += "AND (MX13_REG_EVENTO.MX10_ASIGTURNO<>0 or MX13_REG_EVENTO.MX10_ASIGTURNO<>null) "
             sql += "and MX13_REG_EVENTO.MX10_ASIGTURNO=MX13_REG_EVENTO.MX01_ID) "
-            da = New Oledb.OleDbDataAdapter(sql, objConn3)
+            da = New Oledb.OleDbDataAdapter(sql, objConn)
             ' OLE DB binds ? placeholders by position and ignores these names, so the order must
             ' stay FH1, FH2, FH3.
             da.SelectCommand.Parameters.Add("@MX13_FH1_REAL", maximoNumFault)
@@ -191,7 +191,7 @@ Module MxMd_Funciones
                         sqlregevent += " UPDATE MX13_REG_EVENTO "
                         sqlregevent += " SET MX13_REG_EVENTO.MX01_ID = ? , MX13_REG_EVENTO.FECHAACTUALIZACION = ?"
                         sqlregevent += " WHERE MX13_REG_EVENTO.MX10_ASIGTURNO= ?"
-                        Dim objcmd As New Oledb.OleDbCommand(sqlregevent, objConn3)
+                        Dim objcmd As New Oledb.OleDbCommand(sqlregevent, objConn)
                         ' The binding order must match the ? order: person, update date,
                         ' assignment.
                         objcmd.Parameters.Add("@MX01_ID", dr("MX01_ID"))
@@ -219,8 +219,8 @@ Module MxMd_Funciones
             Confxml.EscribirLog(Mx_Def_Generales.DirLog, "ERROR ocurrio un problema en la consulta de regevent en access", 1)
             Confxml.EscribirLog(Mx_Def_Generales.DirLog, "**************************************************", 1)
         End Try
-        objConn3.Close()
-        objConn3 = Nothing
+        objConn.Close()
+        objConn = Nothing
     End Sub
 
     ''' <summary>
