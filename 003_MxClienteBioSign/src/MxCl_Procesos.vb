@@ -234,7 +234,7 @@ Public Class MxCl_Procesos
         Dim Dr_Huella As DataRow
         Dim HuellaID As Long
         Dim HuellasMalStr As String = ""
-        Dim WsSincronizaHuella2 As MxWs_Huella.MxWs_SincronizaHuella
+        Dim WsSincronizaHuella As MxWs_Huella.MxWs_SincronizaHuella
 
         If Not IsNothing(HuellasMal) Then
             If HuellasMal.Count > 0 Then
@@ -246,11 +246,11 @@ Public Class MxCl_Procesos
                 ' Eliminamos la Coma final.
                 If HuellasMalStr <> "" Then HuellasMalStr = Left(HuellasMalStr, Len(HuellasMalStr) - 1)
 
-                WsSincronizaHuella2 = New MxWs_Huella.MxWs_SincronizaHuella
+                WsSincronizaHuella = New MxWs_Huella.MxWs_SincronizaHuella
                 ' Aqui Realizo la petición de las huellas al servidor mediante WebService
                 For Each ip In Conf.HttpColeccion
-                    WsSincronizaHuella2.Url = Mx_Def_Generales.VarDireccion & ip & "/webservice/MxWs_SincronizaHuella.asmx"
-                    DataSetHuellas = MxStdBioSign.MxCL_Compresion.DecompressDataSet(WsSincronizaHuella2.Bajar_Huellas(Mx_Def_Generales.NumPunto, Mx_Def_Generales.PassCliente, HuellasMalStr))
+                    WsSincronizaHuella.Url = Mx_Def_Generales.VarDireccion & ip & "/webservice/MxWs_SincronizaHuella.asmx"
+                    DataSetHuellas = MxStdBioSign.MxCL_Compresion.DecompressDataSet(WsSincronizaHuella.Bajar_Huellas(Mx_Def_Generales.NumPunto, Mx_Def_Generales.PassCliente, HuellasMalStr))
 
                     For Each Dt_Huellas In DataSetHuellas.Tables
                         For Each Dr_Huella In Dt_Huellas.Rows
@@ -261,7 +261,7 @@ Public Class MxCl_Procesos
                     Next
                 Next ip
 
-                WsSincronizaHuella2 = Nothing
+                WsSincronizaHuella = Nothing
             End If
         End If
 
@@ -708,7 +708,7 @@ Public Class MxCl_Procesos
         Dim dvHuella As DataView
         Dim Instante As Date
         Dim Huella As MxCl_Huella
-        Dim StrConfXML As MxStdBioSign.MxCL_ConfXML
+        Dim ObjConfXML As MxStdBioSign.MxCL_ConfXML
         Dim Parametro As OleDbParameter
         Dim strSql As String
         Try
@@ -737,9 +737,9 @@ Public Class MxCl_Procesos
             End If
 
             ' Escribimos el estado
-            StrConfXML = New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
-            StrConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Se Actualizaron Correctamente " & dtHuella.Rows.Count & " Huellas en Memoria.", 1)
-            StrConfXML = Nothing
+            ObjConfXML = New MxStdBioSign.MxCL_ConfXML(Mx_Def_Generales.FileConf)
+            ObjConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Se Actualizaron Correctamente " & dtHuella.Rows.Count & " Huellas en Memoria.", 1)
+            ObjConfXML = Nothing
 
             dvHuella = Nothing
             adapHuella = Nothing

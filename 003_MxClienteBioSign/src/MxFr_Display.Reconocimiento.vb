@@ -32,7 +32,7 @@ Partial Public Class MxFr_Display
         TiempoReconocimiento = 0
         FechaHra = Now
         ConfXML.EscribirLog(DirLog, "------------------------------------------------------", 1)
-        ConfXML.EscribirLog(DirLog, "Fecha Hora Servidor: " & CStr(FechaHoraReal()), 1)
+        ConfXML.EscribirLog(DirLog, "Fecha Hora Servidor: " & FechaHoraReal(), 1)
         ConfXML.EscribirLog(DirLog, "Se inicia el reconocimiento en la base de datos.", 1)
         ' Asigna el umbral para la identificacion
         oReconocimiento.TemplateBuscado(_TemplateBuscado, Tolerancia)
@@ -82,7 +82,7 @@ Partial Public Class MxFr_Display
         Tiempo = CInt(Ellapsed.TotalMilliseconds)
         TiempoReconocimiento += Tiempo
 
-        ConfXML.EscribirLog(DirLog, "Tiempo Reconocimiento: " & CStr(TiempoReconocimiento) & "ms , en un Universo de: " & Huellas & " huellas", 1)
+        ConfXML.EscribirLog(DirLog, "Tiempo Reconocimiento: " & TiempoReconocimiento & "ms , en un Universo de: " & Huellas & " huellas", 1)
 
         Puntaje = 0
         ' The highest accumulated entry wins. Because the test is <=, a tie goes to the entry

@@ -147,8 +147,8 @@ Partial Public Class MxFr_Display2
                     Id_PersonaMarca = CLng(IdPersona)
 
                     ObjConfLocal.EscribirLog(DirLog, "-", 1)
-                    ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & CStr(objPersonal.IdPersonal), 1)
-                    ObjConfLocal.EscribirLog(DirLog, "Marcacion de Entrada Colacion: " & CStr(FechasHoras.ToString), 1)
+                    ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & objPersonal.IdPersonal, 1)
+                    ObjConfLocal.EscribirLog(DirLog, "Marcacion de Entrada Colacion: " & FechasHoras.ToString, 1)
 
                 Case "AI"
 
@@ -195,8 +195,8 @@ Partial Public Class MxFr_Display2
                     Id_PersonaMarca = CLng(IdPersona)
 
                     ObjConfLocal.EscribirLog(DirLog, "-", 1)
-                    ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & CStr(objPersonal.IdPersonal), 1)
-                    ObjConfLocal.EscribirLog(DirLog, "Marcacion de Entrada Colacion: " & CStr(FechasHoras.ToString), 1)
+                    ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & objPersonal.IdPersonal, 1)
+                    ObjConfLocal.EscribirLog(DirLog, "Marcacion de Entrada Colacion: " & FechasHoras.ToString, 1)
 
             End Select
 
@@ -306,8 +306,8 @@ Partial Public Class MxFr_Display2
                         Id_PersonaMarca = CLng(IdPersona)
 
                         ObjConfLocal.EscribirLog(DirLog, "-", 1)
-                        ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & CStr(objPersonal.IdPersonal), 1)
-                        ObjConfLocal.EscribirLog(DirLog, "Marcacion de Salida : " & CStr(FechasHoras.ToString), 1)
+                        ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & objPersonal.IdPersonal, 1)
+                        ObjConfLocal.EscribirLog(DirLog, "Marcacion de Salida : " & FechasHoras.ToString, 1)
 
                     Else
 
@@ -347,8 +347,8 @@ Partial Public Class MxFr_Display2
                         Id_PersonaMarca = CLng(IdPersona)
 
                         ObjConfLocal.EscribirLog(DirLog, "-", 1)
-                        ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & CStr(objPersonal.IdPersonal), 1)
-                        ObjConfLocal.EscribirLog(DirLog, "Marcacion de Salida : " & CStr(FechasHoras.ToString), 1)
+                        ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & objPersonal.IdPersonal, 1)
+                        ObjConfLocal.EscribirLog(DirLog, "Marcacion de Salida : " & FechasHoras.ToString, 1)
 
 
                     End If
@@ -396,8 +396,8 @@ Partial Public Class MxFr_Display2
                         Id_PersonaMarca = CLng(IdPersona)
 
                         ObjConfLocal.EscribirLog(DirLog, "-", 1)
-                        ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & CStr(objPersonal.IdPersonal), 1)
-                        ObjConfLocal.EscribirLog(DirLog, "Marcacion de Salida : " & CStr(FechasHoras.ToString), 1)
+                        ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & objPersonal.IdPersonal, 1)
+                        ObjConfLocal.EscribirLog(DirLog, "Marcacion de Salida : " & FechasHoras.ToString, 1)
 
                     Else
 
@@ -437,8 +437,8 @@ Partial Public Class MxFr_Display2
                         Id_PersonaMarca = CLng(IdPersona)
 
                         ObjConfLocal.EscribirLog(DirLog, "-", 1)
-                        ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & CStr(objPersonal.IdPersonal), 1)
-                        ObjConfLocal.EscribirLog(DirLog, "Marcacion de Salida : " & CStr(FechasHoras.ToString), 1)
+                        ObjConfLocal.EscribirLog(DirLog, "ID Persona : " & objPersonal.IdPersonal, 1)
+                        ObjConfLocal.EscribirLog(DirLog, "Marcacion de Salida : " & FechasHoras.ToString, 1)
 
                     End If
 
@@ -495,10 +495,10 @@ Partial Public Class MxFr_Display2
         ' Keys 1 to 4, on the top row or the keypad, press the four buttons. Each fires only when
         ' its button is enabled and the button panel is visible, which is the same gating the
         ' mouse has.
-        If (e.KeyCode = Keys.NumPad1 Or e.KeyCode = Keys.D1) And btnEntrada.Enabled And PnlBtn.Visible Then btnEntrada_Click(CType(sender, Object), CType(e, EventArgs))
-        If (e.KeyCode = Keys.NumPad2 Or e.KeyCode = Keys.D2) And BtnSalColacion.Enabled And PnlBtn.Visible Then BtnSalColacion_Click(CType(sender, Object), CType(e, EventArgs))
-        If (e.KeyCode = Keys.NumPad3 Or e.KeyCode = Keys.D3) And BtnEntColacion.Enabled And PnlBtn.Visible Then BtnEntColacion_Click(CType(sender, Object), CType(e, EventArgs))
-        If (e.KeyCode = Keys.NumPad4 Or e.KeyCode = Keys.D4) And BtnSalida.Enabled And PnlBtn.Visible Then BtnSalida_Click(CType(sender, Object), CType(e, EventArgs))
+        If (e.KeyCode = Keys.NumPad1 Or e.KeyCode = Keys.D1) And btnEntrada.Enabled And PnlBtn.Visible Then btnEntrada_Click(sender, e)
+        If (e.KeyCode = Keys.NumPad2 Or e.KeyCode = Keys.D2) And BtnSalColacion.Enabled And PnlBtn.Visible Then BtnSalColacion_Click(sender, e)
+        If (e.KeyCode = Keys.NumPad3 Or e.KeyCode = Keys.D3) And BtnEntColacion.Enabled And PnlBtn.Visible Then BtnEntColacion_Click(sender, e)
+        If (e.KeyCode = Keys.NumPad4 Or e.KeyCode = Keys.D4) And BtnSalida.Enabled And PnlBtn.Visible Then BtnSalida_Click(sender, e)
 
     End Sub
 
@@ -692,7 +692,7 @@ Partial Public Class MxFr_Display2
 
                 VarEstado = "EE2"
                 lblTurno.Text = "Usted no tiene registro"
-                lblPersona.Text = CStr(ObjEmpleado.Nombre & " " & ObjEmpleado.APaterno & " " & ObjEmpleado.AMaterno)
+                lblPersona.Text = ObjEmpleado.Nombre & " " & ObjEmpleado.APaterno & " " & ObjEmpleado.AMaterno
                 lblHora.Text = CStr(FechaHora)
 
                 ' This branch opens and closes its own connection instead of using cnbase.
@@ -757,7 +757,7 @@ Partial Public Class MxFr_Display2
             Call Desabilita_Habilita_Todo(False)
             ' objturno must be set whenever TA is not 0.
             lblTurno.Text = "Tiene Asignado " & objturno.Nombre
-            lblPersona.Text = CStr(ObjEmpleado.Nombre & " " & ObjEmpleado.APaterno & " " & ObjEmpleado.AMaterno)
+            lblPersona.Text = ObjEmpleado.Nombre & " " & ObjEmpleado.APaterno & " " & ObjEmpleado.AMaterno
             lblHora.Text = CStr(FechaHora)
 
             Dim rEventoOtro As New MxCl_RegEventos(cnbase)

@@ -126,7 +126,7 @@ Partial Public Class MxFr_Display3
         Mx_Def_Generales.LeyendoHuellas = False
         ' Zero means no match. Callers must treat 0 as not identified, not as a person ID.
         If IDPers > 0 Then
-            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "El resultado del Reconocimiento Fue la Persona ID: " & CStr(IDPers), 1)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "El resultado del Reconocimiento Fue la Persona ID: " & IDPers, 1)
             ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Con un puntaje total acumulado de: " & PuntajeTotal, 1)
         Else
             ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "No fue posible identificar la huella en Memoria RAM.", 1)
@@ -228,8 +228,8 @@ Partial Public Class MxFr_Display3
         arrRecon = Nothing
         Template = Nothing
         If IDPers > 0 Then
-            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "El resultado del Reconocimiento Fue la Persona ID: " & CStr(IDPers), 1)
-            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Con un puntaje total acumulado de: " & CStr(PuntajeTotal), 1)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "El resultado del Reconocimiento Fue la Persona ID: " & IDPers, 1)
+            ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "Con un puntaje total acumulado de: " & PuntajeTotal, 1)
         Else
             ConfXML.EscribirLog(Mx_Def_Generales.DirLog, "No fue posible identificar la huella en la Base de Datos.", 1)
         End If

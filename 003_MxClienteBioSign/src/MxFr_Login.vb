@@ -122,7 +122,7 @@ Partial Public Class MxFr_Login
                 Else
                     ' Body and last character are passed separately, e.g. "123456785" gives
                     ' "12345678" and "5".
-                    If Not oLN.Valida_Rut(CStr(Mid(rut.Trim, 1, rut.Trim.Length - 1)), CStr(Mid(rut.Trim, rut.Trim.Length, 1))) Then
+                    If Not oLN.Valida_Rut(Mid(rut.Trim, 1, rut.Trim.Length - 1), Mid(rut.Trim, rut.Trim.Length, 1)) Then
                         MsgBox("RUT invalido", MsgBoxStyle.SystemModal, "BioSign - Autenticacion")
                         txtRut.Focus()
                         txtRut.Select(0, rut.Length)

@@ -111,13 +111,13 @@ Module Mx_Def_Generales
         ' now -2147483000 gives 2147483647 + 648 - 2147483000 = 1295 ms. Example across zero:
         ' start -1000, now 500 gives 2147483647 + 500 - 2147482648 = 1499 ms.
         If TiempoMsSysOp < 0 And TiempoMsSysOpAct > 0 Then
-            TiempoTran = 2147483647 + TiempoMsSysOpAct - (TiempoMsSysOp - -2147483648)
+            TiempoTran = Integer.MaxValue + TiempoMsSysOpAct - (TiempoMsSysOp - Integer.MinValue)
         ElseIf TiempoMsSysOp < 0 And TiempoMsSysOpAct < 0 Then
             TiempoTran = TiempoMsSysOpAct - TiempoMsSysOp
         ElseIf TiempoMsSysOp > 0 And TiempoMsSysOpAct > 0 Then
             TiempoTran = TiempoMsSysOpAct - TiempoMsSysOp
         ElseIf TiempoMsSysOp > 0 And TiempoMsSysOpAct < 0 Then
-            TiempoTran = 2147483647 + (TiempoMsSysOpAct - -2147483648) - TiempoMsSysOp
+            TiempoTran = Integer.MaxValue + (TiempoMsSysOpAct - Integer.MinValue) - TiempoMsSysOp
         End If
 
         ' When either tick value is exactly 0 no branch matches, TiempoTran stays 0 and the start
@@ -218,9 +218,7 @@ Module Mx_Def_Generales
     End Function
 
 #Disable Warning BC42105 ' La función solo puede salir de forma explícita con un valor
-#Disable Warning BC42105 ' La función solo puede salir de forma explícita con un valor
     Public Function Identity(ByRef Cn As OleDbConnection, Optional ByRef Tr As OleDbTransaction = Nothing) As String
-#Enable Warning BC42105 ' La función solo puede salir de forma explícita con un valor
 #Enable Warning BC42105 ' La función solo puede salir de forma explícita con un valor
         '--------------------------------------------------------------------------------
         ' Nombre Función: Identity (Semblanza MX)
