@@ -32,28 +32,25 @@ Public Class MxFr_Enrolamiento
     End Sub
 
     Private Sub btnCapturar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCapturar.Click
-        Dim Plantillas As PrilaVia.Definiciones_Generales.HuellaDigital
+        Dim Plantilla As PrilaVia.Definiciones_Generales.HuellaDigital
         Dim Huellas As PrilaVia.Definiciones_Generales.HuellaDigital()
-        Dim IDRut As Long = 0
-        Dim IDDedo As Long = 3
-        Dim stBMP As IO.MemoryStream
+        Dim NroMuestras As Long = 3
         Dim Huella As MxCl_Huella
-        Huellas = PrilaVia.Captura.CapturaHuellas(IDDedo, Me, Gr)
+        Huellas = PrilaVia.Captura.CapturaHuellas(NroMuestras, Me, Gr)
         If Huellas Is Nothing Then Exit Sub
         ' Each template returned becomes a new entry with IdHuella 0, which Grabar reads as not
         ' yet on the server. If capture returns Nothing, the list is left unchanged.
-        For Each Plantillas In Huellas
+        For Each Plantilla In Huellas
             Huella = New MxCl_Huella
-            ' The finger number comes from the last click on pbManos, not from IDDedo.
+            ' The finger number comes from the last click on pbManos, not from NroMuestras.
             Huella.IdDedo = DedoSeleccionado
             Huella.IdPersonal = idPersona
             Huella.IdHuella = 0
-            Huella.IdCRC32 = Plantillas.Template.CRC32
+            Huella.IdCRC32 = Plantilla.Template.CRC32
             Huella.IdCliente = IDCliente
-            Huella.Huella = Plantillas.Template.tpt
-            Huella.Resolucion = Plantillas.Resolucion
+            Huella.Huella = Plantilla.Template.tpt
+            Huella.Resolucion = Plantilla.Resolucion
             oPersona.Huellas.Add(Huella)
-            stBMP = Nothing
         Next
         Me.btnEliminar.Visible = True
         Me.btnEliminar.Left = Me.btnCapturar.Left : btnEliminar.Top = Me.btnCapturar.Top

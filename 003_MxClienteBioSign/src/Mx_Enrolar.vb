@@ -13,33 +13,33 @@ Module Mx_Enrolar
         'Bucle para seguir enrolando hasta que el usuario salga
 
         'Preguntamos si es necesario ingresar a la aplicacion.
-        Dim MFr As MxFr_Login = New MxFr_Login
-        MFr.ShowDialog()
-        IDPerfil = MFr.IDPerfil
-        IDSucursal = MFr.IDSucursal
-        MFr.Dispose()
-        MFr = Nothing
+        Dim frmLogin As MxFr_Login = New MxFr_Login
+        frmLogin.ShowDialog()
+        IDPerfil = frmLogin.IDPerfil
+        IDSucursal = frmLogin.IDSucursal
+        frmLogin.Dispose()
+        frmLogin = Nothing
 
         ' Loops only when the login returned both a nonzero profile and a nonzero branch.
         Do While Not IDPerfil = 0 And Not IDSucursal = 0
 
             'Buscamos al individuo
-            Dim f As MxFr_BusquedaRut = New MxFr_BusquedaRut
-            f.ShowDialog()
-            IDEmpleado = f.IDEmpleado
-            f.Dispose()
-            f = Nothing
+            Dim frmBusqueda As MxFr_BusquedaRut = New MxFr_BusquedaRut
+            frmBusqueda.ShowDialog()
+            IDEmpleado = frmBusqueda.IDEmpleado
+            frmBusqueda.Dispose()
+            frmBusqueda = Nothing
             ' Zero means the search form closed without finding anyone, so enrolment stops.
             If IDEmpleado = 0 Then : Exit Do : End If
 
             'Enrolamos la huella
-            Dim M As MxFr_Enrolamiento = New MxFr_Enrolamiento
+            Dim frmEnrolamiento As MxFr_Enrolamiento = New MxFr_Enrolamiento
             ' The caller's fingerprint control is handed to the enrolment form.
-            M.Gr = Gr
-            M.idPersona = IDEmpleado
-            M.ShowDialog()
-            M.Dispose()
-            M = Nothing
+            frmEnrolamiento.Gr = Gr
+            frmEnrolamiento.idPersona = IDEmpleado
+            frmEnrolamiento.ShowDialog()
+            frmEnrolamiento.Dispose()
+            frmEnrolamiento = Nothing
             If Not MsgBox("Desea seguir enrolando?", MsgBoxStyle.YesNo, "BioSign") = MsgBoxResult.Yes Then
                 Exit Do 'Sino se sale
             End If
