@@ -135,13 +135,13 @@ Public Class MxCl_Estructura
         ' Esta funcion devolverá un arreglo de las tablas que posee la base de datos.
 
         ' Rescatamos todo el conjunto de esquema "Tables"
-        Dim SchemaColumnas As DataTable = Con.GetOleDbSchemaTable(OleDb.OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
+        Dim SchemaTablas As DataTable = Con.GetOleDbSchemaTable(OleDb.OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
 
         ' Hay que tratar al esquema como matriz, por eso usamos un object.
         Dim Registro As DataRow
         ' The "TABLE" restriction leaves out views and system tables.
         Dim Tablas As New ArrayList
-        For Each Registro In SchemaColumnas.Rows
+        For Each Registro In SchemaTablas.Rows
             Tablas.Add(Registro("TABLE_NAME"))
         Next
         Return Tablas.ToArray(GetType(String))
@@ -154,12 +154,12 @@ Public Class MxCl_Estructura
         ' En caso de que la tabla solicitada no exista, retornará FALSE
 
         ' Rescatamos todo el conjunto de esquema "Tables"
-        Dim SchemaColumnas As DataTable = Con.GetOleDbSchemaTable(OleDb.OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
+        Dim SchemaTablas As DataTable = Con.GetOleDbSchemaTable(OleDb.OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
 
         ' Hay que tratar al esquema como matriz, por eso usamos un object.
         Dim Registro As DataRow
         Dim Tablas As New ArrayList
-        For Each Registro In SchemaColumnas.Rows
+        For Each Registro In SchemaTablas.Rows
             Tablas.Add(Registro("TABLE_NAME"))
         Next
 

@@ -76,7 +76,7 @@ Public Class MxFr_BusquedaRut
 
         validar_rut = True
 
-        Dim V As MxStdBioSign.MxCl_Validar = New MxStdBioSign.MxCl_Validar(Mx_Def_Generales.NumPunto, Mx_Def_Generales.PassCliente)
+        Dim ObjValidar As MxStdBioSign.MxCl_Validar = New MxStdBioSign.MxCl_Validar(Mx_Def_Generales.NumPunto, Mx_Def_Generales.PassCliente)
 
         If Rut = Nothing Then
 
@@ -104,7 +104,7 @@ Public Class MxFr_BusquedaRut
         Else
 
             ' Splits into body and check digit, for example "123456785" gives "12345678" and "5".
-            If V.Valida_Rut(Mid(Rut.Trim, 1, Rut.Trim.Length - 1), Mid(Rut.Trim, Rut.Trim.Length, 1)) = False Then
+            If ObjValidar.Valida_Rut(Mid(Rut.Trim, 1, Rut.Trim.Length - 1), Mid(Rut.Trim, Rut.Trim.Length, 1)) = False Then
 
                 MsgBox("RUT invalido", MsgBoxStyle.SystemModal, "BioSign - Autenticacion")
 

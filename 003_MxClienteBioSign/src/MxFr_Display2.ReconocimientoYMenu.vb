@@ -15,7 +15,7 @@ Partial Public Class MxFr_Display2
     Private Function Existe_Huella_BD(ByVal Template As TTemplate, ByRef cnBaseAux As OleDb.OleDbConnection) As Long
         Dim UniversoAnterior As Long
         Dim PuntajeIdentifica As Long
-        Dim TotalPuntaje As Double
+        Dim TiempoReconocimiento As Double
         Dim PuntajeEncontrada As Double
         Dim MxConfLogx As MxStdBioSign.MxCL_ConfXML
         Dim oComand As OleDb.OleDbCommand
@@ -24,8 +24,7 @@ Partial Public Class MxFr_Display2
         Dim ExisteAuten As Boolean
         Dim PuntajeMayor As Long
         Dim TimeAux As TimeSpan
-        Dim fastDate As DateTime
-        Dim RangoDedo As Integer
+        Dim Tiempo As Integer
         Dim ListaPotenciaAux As SortedList = New SortedList
         Dim sqlCadena As String
         Dim x_FechaHoraInicio As DateTime
@@ -35,7 +34,7 @@ Partial Public Class MxFr_Display2
         PuntajeMayor = 0
 
         MxConfLogx = New MxStdBioSign.MxCL_ConfXML(FileConf)
-        TotalPuntaje = 0
+        TiempoReconocimiento = 0
         x_FechaHoraInicio = Now
         MxConfLogx.EscribirLog(DirLog, "------------------------------------------------------", 1)
         MxConfLogx.EscribirLog(DirLog, "Fecha Hora Servidor: " & FechaHoraReal, 1)
@@ -85,14 +84,12 @@ Partial Public Class MxFr_Display2
 
         oReader.Close()
         oComand = Nothing
-        fastDate = Now
-        TimeAux = fastDate.Subtract(x_FechaHoraInicio)
-        RangoDedo = CInt(TimeAux.TotalMilliseconds)
-        ' TotalPuntaje holds elapsed milliseconds here, not a score. It starts at 0, so it equals
-        ' RangoDedo.
-        TotalPuntaje = TotalPuntaje + RangoDedo
+        TimeAux = Now.Subtract(x_FechaHoraInicio)
+        Tiempo = CInt(TimeAux.TotalMilliseconds)
+        ' TiempoReconocimiento starts at 0, so it equals Tiempo.
+        TiempoReconocimiento = TiempoReconocimiento + Tiempo
         MxConfLogx.EscribirLog(DirLog, "Tiempo Reconocimiento: " & _
-                               TotalPuntaje & "ms , en un Universo de: " & UniversoAnterior & " huellas", 1)
+                               TiempoReconocimiento & "ms , en un Universo de: " & UniversoAnterior & " huellas", 1)
 
         PuntajeEncontrada = 0
         For Each ObjPuntaje In ListaPotenciaAux.GetValueList
