@@ -42,7 +42,7 @@ Public Class MxFr_Enrolamiento
         ' yet on the server. If capture returns Nothing, the list is left unchanged.
         For Each Plantilla In Huellas
             Huella = New MxCl_Huella
-            ' The finger number comes from the last click on pbManos, not from NroMuestras.
+            ' The finger number comes from the last click on pbManos.
             Huella.IdDedo = DedoSeleccionado
             Huella.IdPersonal = idPersona
             Huella.IdHuella = 0
